@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports LanralinCommon
-Imports LanralinCommon.Telephony
+Imports AocCommon
+Imports AocCommon.Telephony
 Imports System.Runtime.InteropServices
 Imports tapi3lib
 Imports acttllib
@@ -90,6 +90,7 @@ Imports acttllib
             OriginInbound = &H80
             OriginUser = &H40
             OriginMakeCall = &H20
+            OriginApi = &H8 ' a number handed in through the API
         End Enum
 
 #Region "Properties"
@@ -507,14 +508,14 @@ Imports acttllib
                 Catch ex As Exception
                     ' Any failure in this block, including a missing first address, switches to
                     ' the ExtensionItem fallback below instead of ending the translation.
-                    Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "TranslateAddress - TAPI Error")
+                    Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "TranslateAddress - TAPI Error")
                     bError = True
                 End Try
 
                 If bError Then
                     Try
-                        Dim csa As ExtensionItem
-                        csa = New ExtensionItem
+                        Dim csa As acttllib.ExtensionItem
+                        csa = New acttllib.ExtensionItemClass
                         If Not csa Is Nothing Then
                             With csa
                                 ' If the fallback also throws, the failure is only logged and the
@@ -524,7 +525,7 @@ Imports acttllib
                             End With
                         End If
                     Catch ex As Exception
-                        Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "TranslateAddress - mvarCExtensionItem NOK")
+                        Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "TranslateAddress - mvarCExtensionItem NOK")
                     End Try
                 Else
 
@@ -542,9 +543,9 @@ Imports acttllib
                 ' cases the canonical number falls back to the cleaned input, the dialable number
                 ' is emptied and the result is False.
                 If ex.ErrorCode = &H80040013 Then
-                    Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "Invalid country code")
+                    Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "Invalid country code")
                 Else
-                    Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "TAPI Error: " + ex.Message())
+                    Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Error, Category.Telephony, "TAPI Error: " + ex.Message())
                 End If
                 mvarCanonicalNumber = mvarNumber
                 mvarDialableNumber = ""
@@ -570,7 +571,7 @@ Imports acttllib
             Dim code As Integer
             Dim size As Integer = 0
             'Arrange number into: significant digits and access digits
-            Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInFRA Number: <" & mvarNumber & ">")
+            Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInFRA Number: <" & mvarNumber & ">")
 
             If (Not (mvarCanonicalNumber.Length = 0)) Then
                     If (mvarCanonicalNumber.Chars(0).Equals("+"c)) Then
@@ -582,7 +583,7 @@ Imports acttllib
             size = ExtractSignificantDigits(mvarCanonicalNumber)
 
             strTmp = mvarCanonicalNumber
-            Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInFRA Temp: <" & strTmp & ">, size=" & size)
+            Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInFRA Temp: <" & strTmp & ">, size=" & size)
 
             ' Manage "invalid" country code
             ' e.g: Expert Callback (ie InMarsat, external quasi GSM)
@@ -628,7 +629,7 @@ Imports acttllib
                     strTmp = strTmp.Remove(0, 2)
                     'get the country code digits
                     code = ExtractCountryCode(strTmp)
-                    Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInFRA Canonical: " & strTmp & ", size: " & size)
+                    Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInFRA Canonical: " & strTmp & ", size: " & size)
                     'Now strTmp is the desired complete canonical number, Canonicalize it.
                     If code Then
                         strResult = String.Format("+{0} ", code.ToString)
@@ -716,7 +717,7 @@ Imports acttllib
             Dim nMinAdrSize As Integer
 
             'Arrange number into: significant digits and access digits
-            Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInOtherCountries Number: <" & mvarNumber & ">")
+            Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInOtherCountries Number: <" & mvarNumber & ">")
 
             If (Not (mvarCanonicalNumber.Length = 0)) Then
                 If (mvarCanonicalNumber.Chars(0).Equals("+"c)) Then
@@ -742,7 +743,7 @@ Imports acttllib
             size = ExtractSignificantDigits(mvarCanonicalNumber)
 
             strTmp = mvarCanonicalNumber
-            Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, " CanonicalTranslationInOtherCountries csTemp: <" & strTmp & ">, size: " & size)
+            Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, " CanonicalTranslationInOtherCountries csTemp: <" & strTmp & ">, size: " & size)
 
             ' Manage "invalid" country code
             ' e.g: Expert Callback (ie InMarsat, external quasi GSM)
@@ -772,7 +773,7 @@ Imports acttllib
                     '     remove "00"
                     strTmp = strTmp.Remove(0, 2)
                     code = ExtractCountryCode(strTmp)
-                    Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInOtherCountries Canonical: " & mvarCanonicalNumber & ", size: " & size)
+                    Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, Severity.Information, Category.Trace, "CanonicalTranslationInOtherCountries Canonical: " & mvarCanonicalNumber & ", size: " & size)
                     'at this point code contains the country code
                     If (code) Then
 

@@ -7,7 +7,6 @@ Imports System.Web.Services
 Imports System.Runtime.InteropServices
 Imports ValtaZa.PhoneService
 Imports System.Xml
-Imports ValtaZa.OxoService
 Imports aocCommon
 ''' <summary>
 ''' The three GUIDs fix the COM identity of the class, its interface and its event interface.
@@ -276,7 +275,7 @@ Public Class ExtensionItem
 
         strTmp = strToDial
 
-        m_ToBeTranslateAddress.Number(ValtaZa.Address.aocAddressCallOrigin.aocAddressCallOriginApi) = strTmp
+        m_ToBeTranslateAddress.Number(ValtaZa.Address.lanralinAddressCallOrigin.OriginApi) = strTmp
 
         If m_ToBeTranslateAddress.CanonicalNumber.Length <> 0 Then
             CanonicalNumber = m_ToBeTranslateAddress.CanonicalNumber
@@ -429,7 +428,7 @@ Public Class ExtensionItem
 
     Private m_login As String
     Private m_password As String
-    Private m_OxoUserProfile As OXOuserProfile
+    Private m_OxoUserProfile As OxoService.OXOuserProfile
     Private m_bExpectServiceStateNotification As Boolean
     '-------------------------------------------
     'Internal  declarations
@@ -623,7 +622,7 @@ Public Class ExtensionItem
             ' Text mode passes ForwardAddress verbatim, so TmpAddress is set only for the number
             ' modes. It holds the dialable form when Address yields one, else the raw input.
             If ForwardMode <> aocForwardModes.Text Then
-                Address.Number(ValtaZa.Address.aocAddressCallOrigin.aocAddressCallOriginApi) = ForwardAddress
+                Address.Number(ValtaZa.Address.lanralinAddressCallOrigin.OriginApi) = ForwardAddress
 
                 If Address.DialableNumber.Length <> 0 Then
                     TmpAddress = Address.DialableNumber
@@ -940,13 +939,13 @@ Public Class ExtensionItem
     'Oxo user profile
     'We need this attribute in order to know the vmail subscribe and service indication codes
     '*******************************************************************************************
-    <ComVisible(False)> ReadOnly Property OxoUserProfile() As OXOuserProfile
+    <ComVisible(False)> ReadOnly Property OxoUserProfile() As OxoService.OXOuserProfile
         Get
             Try
                 ' Fetched once from the switch and cached. A failure is logged and returns
                 ' Nothing, and the next read tries again.
                 If m_OxoUserProfile Is Nothing Then
-                    Dim oOxoUserProfileResult As OXOuserProfileResult
+                    Dim oOxoUserProfileResult As OxoService.OXOuserProfileResult
                     oOxoUserProfileResult = m_Session.getOXOUserProfile(UserLogin)
                     m_OxoUserProfile = oOxoUserProfileResult.oxoUserProfile
                 End If
@@ -1034,7 +1033,7 @@ Public Class ExtensionItem
         Log_const.MyGLog.Add(Assembly.valtaza, Severity.Information, Category.Comments, "Raise Event Monitoring Address: " + Address.ToString)
         If Not m_IpApi Is Nothing Then
             If Not bFirstInit Then
-                IPAPI.IPSetInit()
+                IPAPI.IPSetInit(0)
             Else
                 bFirstInit = False
             End If
@@ -1594,7 +1593,7 @@ Public Class ExtensionItem
             Dim tempString As String
             ' HomeNumber is translated as Forward does, falling back to the raw string. Returns
             ' True only when the switch returns code 0; any error or exception gives False.
-            newAddress.Number(ValtaZa.Address.aocAddressCallOrigin.aocAddressCallOriginApi) = HomeNumber
+            newAddress.Number(ValtaZa.Address.lanralinAddressCallOrigin.OriginApi) = HomeNumber
             If newAddress.DialableNumber.Length <> 0 Then
                 tempString = newAddress.DialableNumber
             Else

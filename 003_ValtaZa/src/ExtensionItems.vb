@@ -166,7 +166,7 @@ Public Class ExtensionItems
     ''' <summary>
     ''' Takes a 1-based index or a UserLogin key; an unknown one is logged and gives Nothing.
     ''' </summary>
-    Public ReadOnly Property Item(ByVal vntIndexKey As Object) As ExtensionItem
+    Default Public ReadOnly Property Item(ByVal vntIndexKey As Object) As ExtensionItem
         Get
             Item = Nothing
             Try
@@ -276,7 +276,7 @@ Public Class ExtensionItems
 
         For Each Ext In mCol
             If Ext.UserLogin = UserLogin Then
-                mCol.Remove(Ext.EntryID)
+                mCol.Remove(UserLogin)
                 Ext = Nothing
                 Exit Sub
             End If

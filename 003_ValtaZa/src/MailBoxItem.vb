@@ -15,7 +15,7 @@ Public Class MailBoxItem
     ''' Service cause codes are cast straight to this enum in ForwardNoHeader, so these numbers
     ''' must match the service's codes.
     ''' </summary>
-    Public Enum aocForwardResultCause As Integer
+    Public Enum lanralinForwardResultCause As Integer
         DND = 0
         Full = 1
         Unknown = 2
@@ -395,7 +395,7 @@ Public Class MailBoxItem
                 ' result.destinations are overwritten with its cause.
                 For Each dest In pDestinations
                     If Not dest Is Nothing Then
-                        dest.Result = aocForwardResultCause.Ok
+                        dest.Result = lanralinForwardResultCause.Ok
                     End If
                 Next
                 If Not result.destinations Is Nothing Then
@@ -405,7 +405,7 @@ Public Class MailBoxItem
                                 ' Matched on mailbox number; the first matching result item
                                 ' wins.
                                 If resultItem.key = dest.MailboxNumber Then
-                                    dest.Result = CType(resultItem.cause, aocForwardResultCause)
+                                    dest.Result = CType(resultItem.cause, lanralinForwardResultCause)
                                     Exit For
                                 End If
                             Next

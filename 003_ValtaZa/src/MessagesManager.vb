@@ -1,4 +1,4 @@
-Imports LanralinCommon
+Imports AocCommon
 Imports System.Xml.Serialization
 
 ''' <summary>
@@ -20,7 +20,7 @@ Public Class MessagesManager
 #Region "States Enum"
     <System.Runtime.InteropServices.GuidAttribute("06B8B20D-F0B8-35D0-8F62-86C1C4E29F91")> _
     <System.Runtime.InteropServices.ComVisibleAttribute(True)> _
-    Public Enum lanralinMessageItemState
+    Public Enum aocMessageItemState
         ''' <summary>
         ''' Unlogged has the value 0, the enum default. Record and Hangup return it on failure
         ''' through Nothing.
@@ -44,7 +44,7 @@ Public Class MessagesManager
     Public Delegate Sub CapabilitiesEventHandler(ByRef cmd As MessagingService.IMCommands)
     Public Event Capabilities As CapabilitiesEventHandler
 
-    Public Delegate Sub StateChangedEventHandler(ByRef state As lanralinMessageItemState)
+    Public Delegate Sub StateChangedEventHandler(ByRef state As aocMessageItemState)
     Public Event StateChanged As StateChangedEventHandler
 
 #End Region
@@ -195,7 +195,7 @@ Public Class MessagesManager
     ''' &lt;FontSizeNormal&gt;8&lt;/FontSizeNormal&gt; &lt;/SNIPPET&gt;
     ''' </remarks>
     <System.Runtime.InteropServices.DispId(5)> _
-    Public Function Record(ByRef RecItem As RecordItem) As lanralinMessageItemState
+    Public Function Record(ByRef RecItem As RecordItem) As aocMessageItemState
         Dim ret As MessagingService.IMResult
         ' Nothing for an enum is 0, so any exception below returns Unlogged.
         Record = Nothing
@@ -292,7 +292,7 @@ Public Class MessagesManager
     End Sub
 
     <System.Runtime.InteropServices.DispId(9)> _
-    Public Function Hangup() As lanralinMessageItemState
+    Public Function Hangup() As aocMessageItemState
         Dim ret As MessagingService.IMResult = Nothing
 
         Try

@@ -99,6 +99,7 @@ Imports System.Threading
         Public response As System.Net.HttpWebResponse
         Public streamResponse As System.IO.Stream
         Public initiator As OtsSoapEvent
+        Public decoder As Decoder = Encoding.UTF8.GetDecoder()
 
         Public Sub New()
             MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "RequestState object creation")
@@ -292,6 +293,53 @@ Imports System.Threading
         End Try
         MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "End Sub OTSSoapEvent::ProcessRequest")
     End Sub
+    ''' <summary>
+    ''' Ends BeginGetResponse and starts reading the event stream of the response.
+    ''' </summary>
+    Private Shared Sub RespCallback(ByVal ar As IAsyncResult)
+        Dim state As RequestState = CType(ar.AsyncState, RequestState)
+        Try
+            state.response = CType(state.request.EndGetResponse(ar), System.Net.HttpWebResponse)
+            state.streamResponse = state.response.GetResponseStream()
+            state.streamResponse.BeginRead(state.BufferRead, 0, state.BufferRead.Length, New AsyncCallback(AddressOf OtsSoapEvent.ReadCallback), state)
+        Catch ex As Exception
+            MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_ERROR, Category.WmcError, "OTSSoapEvent::RespCallback exception occur: " & ex.ToString())
+            state.initiator.SoapEventLinkDown()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Each message of the stream ends with STX and goes to AnalyseEvent. The end of the stream
+    ''' or an error flags the link down.
+    ''' </summary>
+    Private Shared Sub ReadCallback(ByVal ar As IAsyncResult)
+        Dim state As RequestState = CType(ar.AsyncState, RequestState)
+        Try
+            Dim read As Integer = state.streamResponse.EndRead(ar)
+            If read > 0 Then
+                Dim chars(state.decoder.GetCharCount(state.BufferRead, 0, read) - 1) As Char
+                state.decoder.GetChars(state.BufferRead, 0, read, chars, 0)
+                state.requestData.Append(chars)
+                Dim text As String = state.requestData.ToString()
+                Dim pos As Integer = text.IndexOf(ChrW(2))
+                Do While pos >= 0
+                    state.initiator.AnalyseEvent(text.Substring(0, pos))
+                    text = text.Substring(pos + 1)
+                    pos = text.IndexOf(ChrW(2))
+                Loop
+                state.requestData = New StringBuilder(text)
+                state.streamResponse.BeginRead(state.BufferRead, 0, state.BufferRead.Length, New AsyncCallback(AddressOf OtsSoapEvent.ReadCallback), state)
+            Else
+                MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "OTSSoapEvent::ReadCallback end of event stream")
+                state.response.Close()
+                state.initiator.SoapEventLinkDown()
+            End If
+        Catch ex As Exception
+            MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_ERROR, Category.WmcError, "OTSSoapEvent::ReadCallback exception occur: " & ex.ToString())
+            state.initiator.SoapEventLinkDown()
+        End Try
+    End Sub
+
     'Make Http SOAP events request in Asynchronous way.
     Private Function MakeSoapMessage(ByVal sSoapEnv As String, ByVal sSoapAction As String) As String
         MakeSoapMessage = String.Empty

@@ -29,7 +29,7 @@ Public Class RetryProxy
             Dim ex As System.Net.WebException = DirectCast(msg.Exception, System.Net.WebException)
             ' Check type of the exception
             If (ex.Status = System.Net.WebExceptionStatus.KeepAliveFailure) Then
-                Log_const.MyGLog.Add(LanralinCommon.Assembly.ValtaZa, LanralinCommon.Severity.Warning, LanralinCommon.Category.Network, "KeepAliveFailure occured, retrying...")
+                Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Warning, AocCommon.Category.Network, "KeepAliveFailure occured, retrying...")
                 ' The same call message is sent again to the same target, with the original
                 ' arguments.
                 msg = System.Runtime.Remoting.RemotingServices.ExecuteMessage(m_target, CType(message, System.Runtime.Remoting.Messaging.IMethodCallMessage))

@@ -1,5 +1,5 @@
 Imports aocutils
-Imports LanralinCommon
+Imports AocCommon
 Imports tapi3lib
 Imports acttllib
 Imports System.Runtime.InteropServices

@@ -1,4 +1,4 @@
-Imports LanralinCommon
+Imports AocCommon
 Imports ValtaZa.Configuration
 
 ''' <summary>

@@ -2,8 +2,8 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 
-Imports LanralinCommon.Telephony
-Imports LanralinCommon
+Imports AocCommon.Telephony
+Imports AocCommon
 
 ''' <summary>
 ''' COM clients bind to these three GUIDs. Changing any of them breaks existing registrations.
@@ -20,7 +20,7 @@ Public Class RecordItem
 
     Private mvarAttachment As Attachment
 
-    Private _state As MessagesManager.lanralinMessageItemState
+    Private _state As MessagesManager.aocMessageItemState
     Private _DraftUrls() As String
     <ComVisible(False)> _
     Public ReadOnly Property DraftUrls() As String()
@@ -31,7 +31,7 @@ Public Class RecordItem
                 ' effect.
                 DraftUrlsList = m_Session.getDraftUrl()
 
-                State = CType(DraftUrlsList.state, MessagesManager.lanralinMessageItemState)
+                State = CType(DraftUrlsList.state, MessagesManager.aocMessageItemState)
 
             Catch ex As Exception
                 MyGLog.Add(Assembly.Dial, Severity.Error, Category.telephony, "DraftUrl exception occur: " & ex.ToString)
@@ -73,11 +73,11 @@ Public Class RecordItem
 
 #End Region
 
-    Public Property State() As MessagesManager.lanralinMessageItemState
+    Public Property State() As MessagesManager.aocMessageItemState
         Get
             State = _state
         End Get
-        Set(ByVal Value As MessagesManager.lanralinMessageItemState)
+        Set(ByVal Value As MessagesManager.aocMessageItemState)
             ' Only stores the value. No event is raised, unlike the Device setters.
             If _state <> Value Then
                 _state = Value
@@ -85,13 +85,13 @@ Public Class RecordItem
         End Set
     End Property
 
-    Public Function Append() As MessagesManager.lanralinMessageItemState
+    Public Function Append() As MessagesManager.aocMessageItemState
         Dim AppendResult As ValtaZa.MessagingService.IMResult = Nothing
         ' On an exception the error is logged and not rethrown. State keeps its previous value, so
         ' callers cannot tell a failure from an unchanged state.
         Try
             AppendResult = m_Session.append
-            State = CType(AppendResult.state, MessagesManager.lanralinMessageItemState)
+            State = CType(AppendResult.state, MessagesManager.aocMessageItemState)
         Catch ex As Exception
             MyGLog.Add(Assembly.Dial, Severity.Error, Category.telephony, "Append exception occur: " & ex.ToString)
         End Try
@@ -99,11 +99,11 @@ Public Class RecordItem
     End Function
 
 
-    Public Function Cancel() As MessagesManager.lanralinMessageItemState
+    Public Function Cancel() As MessagesManager.aocMessageItemState
         Dim AppendResult As ValtaZa.MessagingService.IMResult = Nothing
         Try
             AppendResult = m_Session.cancel
-            State = CType(AppendResult.state, MessagesManager.lanralinMessageItemState)
+            State = CType(AppendResult.state, MessagesManager.aocMessageItemState)
         Catch ex As Exception
             MyGLog.Add(Assembly.Dial, Severity.Error, Category.telephony, "Cancel exception occur: " & ex.ToString)
         End Try
@@ -113,14 +113,14 @@ Public Class RecordItem
     ''' <summary>
     ''' Errors are handled the same way as in Append: logged, and the last known State is returned.
     ''' </summary>
-    Public Function Play(Optional ByRef Position As Integer = 0) As MessagesManager.lanralinMessageItemState
+    Public Function Play(Optional ByRef Position As Integer = 0) As MessagesManager.aocMessageItemState
         MyGLog.Add(Assembly.Dial, Severity.Info, Category.trace, "Begin Function Play")
 
         Dim PlayresultItems As ValtaZa.MessagingService.IMPlayResult = Nothing
         Try
             If MsgHeader IsNot Nothing Then
                 PlayresultItems = m_Session.play("")
-                State = CType(PlayresultItems.state, MessagesManager.lanralinMessageItemState)
+                State = CType(PlayresultItems.state, MessagesManager.aocMessageItemState)
                 If Position <> Nothing Then
                     Position = PlayresultItems.position
                 End If
@@ -133,11 +133,11 @@ Public Class RecordItem
         Return State
     End Function
 
-    Public Function [Stop]() As MessagesManager.lanralinMessageItemState
+    Public Function [Stop]() As MessagesManager.aocMessageItemState
         Dim StopResult As ValtaZa.MessagingService.IMResult = Nothing
         Try
             StopResult = m_Session.stop
-            State = CType(StopResult.state, MessagesManager.lanralinMessageItemState)
+            State = CType(StopResult.state, MessagesManager.aocMessageItemState)
 
         Catch ex As Exception
             MyGLog.Add(Assembly.Dial, Severity.Error, Category.telephony, "Stop exception occur: " & ex.ToString)
@@ -145,11 +145,11 @@ Public Class RecordItem
         Return State
     End Function
 
-    Public Function Pause(Optional ByRef Position As Integer = 0) As MessagesManager.lanralinMessageItemState
+    Public Function Pause(Optional ByRef Position As Integer = 0) As MessagesManager.aocMessageItemState
         Dim PauseResult As ValtaZa.MessagingService.IMPauseResult = Nothing
         Try
             PauseResult = m_Session.pause
-            State = CType(PauseResult.state, MessagesManager.lanralinMessageItemState)
+            State = CType(PauseResult.state, MessagesManager.aocMessageItemState)
             If Position <> Nothing Then
                 Position = PauseResult.position
             End If
@@ -159,7 +159,7 @@ Public Class RecordItem
         Return State
     End Function
 
-    Public Function Send(ByRef pDestinations() As RecordDestination) As MessagesManager.lanralinMessageItemState
+    Public Function Send(ByRef pDestinations() As RecordDestination) As MessagesManager.aocMessageItemState
         Dim IMSendResult As ValtaZa.MessagingService.IMSendResult = Nothing
         ' pDestinations is read here, outside the Try, so it must not be Nothing. The array gets
         ' one slot more than the input. Non-null records are packed from index 0, and any slots
@@ -183,7 +183,7 @@ Public Class RecordItem
             ' The header field is sent directly. The constructor fills it, so the defaults from
             ' Initialize apply unless the caller replaced the header.
             IMSendResult = m_Session.send(IMDestinations, _MsgHeader)
-            State = CType(IMSendResult.state, MessagesManager.lanralinMessageItemState)
+            State = CType(IMSendResult.state, MessagesManager.aocMessageItemState)
 
             'Unused results returned in send destination structure cases
             i = 0

@@ -600,4 +600,175 @@ Namespace OxoService
         Public homeNumber As String
     End Class
 
+    ''' <summary>
+    ''' The system's global properties. No field of it is read by the library.
+    ''' </summary>
+    <System.Xml.Serialization.SoapTypeAttribute("OXOGlobalProperties", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class OXOGlobalProperties
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("OXOGlobalPropertiesInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class OXOGlobalPropertiesInvoke
+
+        Public sessionId As String
+
+        Public oxoGlobalProperties As OXOGlobalProperties
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("OXOTimeResult", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class OXOTimeResult
+
+        Public status As AlcStatus
+
+        Public time As Date
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("setOXOTimeInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class setOXOTimeInvoke
+
+        Public sessionId As String
+
+        Public time As Date
+    End Class
+
+    ''' <summary>
+    ''' The profile of the user loginName, read within sessionId.
+    ''' </summary>
+    <System.Xml.Serialization.SoapTypeAttribute("getOXOuserProfileInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class getOXOuserProfileInvoke
+
+        Public sessionId As String
+
+        Public loginName As String
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("OXOuserProfileResult", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class OXOuserProfileResult
+
+        Public status As AlcStatus
+
+        ''' <summary>
+        ''' Nothing when the response has no profile, so check status first.
+        ''' </summary>
+        Public oxoUserProfile As OXOuserProfile
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("OXOuserProfile", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class OXOuserProfile
+
+        ''' <summary>
+        ''' The user's voice-mail number. It can be empty while the voice-mail system is not ready.
+        ''' </summary>
+        Public vmailNumber As String
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("setOXOUserProfileInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class setOXOUserProfileInvoke
+
+        Public sessionId As String
+
+        Public loginName As String
+
+        Public oxoUserProfile As OXOuserProfile
+    End Class
+
+    ''' <summary>
+    ''' Returned by setOXOUserProfile only. A type of its own, not AlcStatus; no field of it is
+    ''' read by the library.
+    ''' </summary>
+    <System.Xml.Serialization.SoapTypeAttribute("AdminStatus", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class AdminStatus
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("AlcGetLicenseResult", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class AlcGetLicenseResult
+
+        Public status As AlcStatus
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("AlcLicenseAppInfo", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class AlcLicenseAppInfo
+
+        Public status As AlcStatus
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("GetNetworkGlobalPropertiesResult", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class GetNetworkGlobalPropertiesResult
+
+        Public status As AlcStatus
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("SetNetworkGlobalPropertiesInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class SetNetworkGlobalPropertiesInvoke
+
+        Public sessionId As String
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("SetNetworkGlobalPropertiesResult", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class SetNetworkGlobalPropertiesResult
+
+        Public status As AlcStatus
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("AddNodeInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class AddNodeInvoke
+
+        Public sessionId As String
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("AddResult", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class AddResult
+
+        Public status As AlcStatus
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("SetNodeInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class SetNodeInvoke
+
+        Public sessionId As String
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("DeleteNodeInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class DeleteNodeInvoke
+
+        Public sessionId As String
+    End Class
+
+    ''' <summary>
+    ''' The user is selected by loginName within sessionId, as for SetOXOUserStateInvoke.
+    ''' </summary>
+    <System.Xml.Serialization.SoapTypeAttribute("GetOXOUserStateInvoke", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class GetOXOUserStateInvoke
+
+        Public sessionId As String
+
+        Public loginName As String
+    End Class
+
+    <System.Xml.Serialization.SoapTypeAttribute("GetOXOUserStateResult", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class GetOXOUserStateResult
+
+        Public status As AlcStatus
+
+        Public oxoUserState As OXOUserState
+    End Class
+
+    ''' <summary>
+    ''' Named by SoapInclude on the proxy only: a user in short form.
+    ''' </summary>
+    <System.Xml.Serialization.SoapTypeAttribute("ShortOXOUser", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class ShortOXOUser
+
+        Public loginName As String
+    End Class
+
+    ''' <summary>
+    ''' Named by SoapInclude on the proxy only: a line the system refused.
+    ''' </summary>
+    <System.Xml.Serialization.SoapTypeAttribute("RejectedLine", "xmlapi.lormevan.com/oxo/types")> _
+    Public Class RejectedLine
+
+        Public number As String
+    End Class
+
 End Namespace

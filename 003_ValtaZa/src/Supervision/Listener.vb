@@ -1,6 +1,6 @@
-Imports LanralinCommon.Telephony.BusinessBaseComponents
-Imports LanralinCommon.Telephony.BCComponents
-Imports LanralinCommon
+Imports AocCommon.Telephony.BusinessBaseComponents
+Imports AocCommon.Telephony.BCComponents
+Imports AocCommon
 Imports PriritecExtentionCommon
 
 Imports Microsoft.Practices.EnterpriseLibrary.Common
@@ -39,6 +39,7 @@ Namespace Supervision
         External = 32
         Incoming = 64
         Outgoing = 128
+        Held = 256
     End Enum
 
     ''' <summary>

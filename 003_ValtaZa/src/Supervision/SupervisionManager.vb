@@ -1,12 +1,12 @@
-Imports LanralinCommon.Telephony.CTI.XmlSrv
-Imports LanralinCommon.Telephony.CTI
+Imports AocCommon.Telephony.CTI.XmlSrv
+Imports AocCommon.Telephony.CTI
 Namespace Supervision
 
 Public Class SupervisionManager
 
     Private WithEvents m_Sites As SiteCollection
-    Private m_CSNetwork As LanralinCS.CSNetwork
-    Private mvarSessionEntryID As String, m_LanralinCS As LanralinCS.CaocCentralServices, m_Session As Session
+    Private m_CSNetwork As AocCS.CSNetwork
+    Private mvarSessionEntryID As String, m_LanralinCS As AocCS.CaocCentralServices, m_Session As Session
 
     Public Function Connect() As Boolean
         Return Connect(False)
@@ -14,12 +14,12 @@ Public Class SupervisionManager
 
     Public Function Connect(ByVal bLocalOnly As Boolean) As Boolean
         If Not (m_LanralinCS Is Nothing) Then
-            Dim cn As LanralinCS.CSNode
+            Dim cn As AocCS.CSNode
             If m_LanralinCS.GetNetworkGlobalProperties(bLocalOnly, m_CSNetwork) = 0 Then
                 If Not (m_CSNetwork Is Nothing) Then
 
 
-                    Dim nodes() As LanralinCS.CSNode = Nothing
+                    Dim nodes() As AocCS.CSNode = Nothing
                     If m_CSNetwork.getNodes(nodes) = 0 Then
                         If Not (nodes Is Nothing) Then
                             For Each cn In nodes
@@ -98,11 +98,11 @@ Public Class SupervisionManager
         End Set
     End Property
 
-    Public Property LanralinCentralServices() As LanralinCS.CaocCentralServices
+    Public Property AocCentralServices() As AocCS.CaocCentralServices
         Get
             Return m_LanralinCS
         End Get
-        Set(ByVal value As LanralinCS.CaocCentralServices)
+        Set(ByVal value As AocCS.CaocCentralServices)
             m_LanralinCS = value
         End Set
     End Property

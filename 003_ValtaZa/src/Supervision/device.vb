@@ -1,9 +1,9 @@
 Option Strict Off
 Option Explicit On
-Imports werror = LanralinCommon.WError
+Imports werror = AocCommon.WError
 
 Imports ValtaZa.SupervisionService
-Imports LanralinCommon
+Imports AocCommon
 
 Namespace Supervision
 

@@ -31,6 +31,13 @@ Namespace SupervisionService
         
         local
     End Enum
+
+    ''' <summary>
+    ''' Nomad mode as the devices test it: activated is the nomad mode on another phone.
+    ''' </summary>
+    Public Enum XmlNomadMode
+        activated = NomadMode.privatePhone
+    End Enum
     
     <System.Xml.Serialization.XmlTypeAttribute(Namespace:="http://xmlapi.lormevan.com/supervision/types")>  _
     Public Enum AlcOverflowType

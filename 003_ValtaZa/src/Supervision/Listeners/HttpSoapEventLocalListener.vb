@@ -25,7 +25,7 @@ Namespace Supervision.Listeners
         Private WithEvents service As XMLServices
 
         'Events
-        Public Event ConnectionStatusChangeEventHandler As IListener.ConnectionStatusChangeEventHandlerEventHandler
+        Public Event ConnectionStatusChangeEventHandler As IListener.ConnectionStatusChangeEventHandlerEventHandler Implements IListener.ConnectionStatusChangeEventHandler
 #End Region
 
 #Region "Constructors"

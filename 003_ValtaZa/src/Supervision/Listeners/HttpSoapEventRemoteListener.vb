@@ -1,5 +1,5 @@
-Imports LanralinCommon
-Imports LanralinCommon.Telephony.CTI.XmlSrv
+Imports AocCommon
+Imports AocCommon.Telephony.CTI.XmlSrv
 
 
 Namespace Supervision.Listeners
@@ -10,7 +10,7 @@ Namespace Supervision.Listeners
     ''' <remarks></remarks>
     Public Class HttpSoapEventRemoteListener
         Inherits HttpSoapEventListener
-        Implements Listeners.IListener
+        Implements IListener
 
 
 #Region "Constants"
@@ -30,7 +30,7 @@ Namespace Supervision.Listeners
 #Region "Events"
 
         Public Event ConnectionStatusChangeEventHandler(ByVal sender As Object, _
-              ByVal e As ValtaZa.Supervision.Listeners.ConnectionStatusEventArgs) Implements ValtaZa.Supervision.Listeners.IListener.ConnectionStatusChangeEventHandler
+              ByVal e As ConnectionStatusEventArgs) Implements IListener.ConnectionStatusChangeEventHandler
 
 #End Region
 
@@ -72,7 +72,7 @@ Namespace Supervision.Listeners
             Net.ServicePointManager.UseNagleAlgorithm = False
 
             m_xmlApp = New ValtaZa.AppService.XmlAppService
-            m_xmlSupervision = CType(LanralinCommon.Telephony.CTI.XmlSrv.RetryProxy.CreateProxy _
+            m_xmlSupervision = CType(RetryProxy.CreateProxy _
                 (GetType(ValtaZa.SupervisionService.XmlSupervisionService)), ValtaZa.SupervisionService.XmlSupervisionService)
 
             m_xmlApp.Proxy = m_WebProxy
@@ -107,7 +107,7 @@ Namespace Supervision.Listeners
 #Region "Connect"
 
 
-        Public Overloads Function Connect() As Boolean Implements ValtaZa.Supervision.Listeners.IListener.Connect
+        Public Overloads Function Connect() As Boolean Implements IListener.Connect
 
             EventStartSubscribe()
 
@@ -162,7 +162,7 @@ Namespace Supervision.Listeners
                                             RaiseEvent ConnectionStatusChangeEventHandler(Me, _
                                                     New ConnectionStatusEventArgs(ConnectionStatus.InService))
                                         Else
-                                            Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Errore, _
+                                            Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Errore, _
                                                 Category.XmlSrv, _
                                                 "Supervision Listener Connect response error: Code " & _
                                                 response.code.ToString & " - Label " & _
@@ -178,7 +178,7 @@ Namespace Supervision.Listeners
                                     m_site.UpdateDeviceList()
 
                                 Case Else
-                                    Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Errore, _
+                                    Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Errore, _
                                         Category.XmlSrv, _
                                         "Supervision Listener Connect LoginFromApp response error: Code " & _
                                         loginResponse.status.code.ToString & " - Label " & _
@@ -186,11 +186,11 @@ Namespace Supervision.Listeners
                                         m_site.Name & "/ IP:" & m_site.IPAddress)
                             End Select
                         Else
-                            Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Errore, _
+                            Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Errore, _
                                 Category.XmlSrv, "LoginFromApp empty result status")
                         End If
                     Else
-                        Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Errore, _
+                        Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Errore, _
                             Category.XmlSrv, "LoginFromApp empty result")
                     End If
                 End If
@@ -210,7 +210,7 @@ Namespace Supervision.Listeners
                 RaiseEvent ConnectionStatusChangeEventHandler(Me, _
                     New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
 
-                Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Allarme, _
+                Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Allarme, _
                     Category.TapiUnmanaged, ex.ToString)
 
             End Try
@@ -226,7 +226,7 @@ Namespace Supervision.Listeners
 
 #Region "Unsubscribe"
 
-        Public Overloads Function Disconnect() As Boolean Implements ValtaZa.Supervision.Listeners.IListener.Disconnect
+        Public Overloads Function Disconnect() As Boolean Implements IListener.Disconnect
             UnSubscribe()
 
             EventStopSubscribe()
@@ -243,7 +243,7 @@ Namespace Supervision.Listeners
                         RaiseEvent ConnectionStatusChangeEventHandler(Me, _
                                     New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
                         If unregResponse.code <> 0 Then
-                            Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Errore, _
+                            Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Errore, _
                                 Category.XmlSrv, _
                                 "Supervision Listener Disconnect response error: Code " & _
                                 unregResponse.code.ToString & " - Label " & _
@@ -258,7 +258,7 @@ Namespace Supervision.Listeners
                 m_bIsConnected = False
 
             Catch ex As Exception
-                Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Allarme, _
+                Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Allarme, _
                     Category.TapiUnmanaged, ex.ToString)
                 m_bIsConnected = False
                 RaiseEvent ConnectionStatusChangeEventHandler(Me, _
@@ -299,7 +299,7 @@ Namespace Supervision.Listeners
                                 Next
                             End If
                         Else
-                            Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Errore, _
+                            Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Errore, _
                                 Category.XmlSrv, _
                                 "Supervision Listener snapshot response error: Code " & _
                                 snapshotResult.status.code.ToString & " - Label " & _
@@ -314,7 +314,7 @@ Namespace Supervision.Listeners
 
             Catch ex As Exception
                 m_bIsConnected = False
-                Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Allarme, _
+                Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Allarme, _
                     Category.TapiUnmanaged, ex.ToString)
             End Try
 
@@ -337,7 +337,7 @@ Namespace Supervision.Listeners
                 End If
 
             Catch ex As Exception
-                Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Allarme, _
+                Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Allarme, _
                     Category.TapiUnmanaged, ex.ToString)
             End Try
 
@@ -358,7 +358,7 @@ Namespace Supervision.Listeners
                 End If
 
             Catch ex As Exception
-                Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, Severity.Allarme, _
+                Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, Severity.Allarme, _
                     Category.TapiUnmanaged, ex.ToString)
             End Try
 
@@ -391,7 +391,7 @@ Namespace Supervision.Listeners
         Public Shared Sub LinkDownWaitProc(ByVal task As Object, _
                     ByVal timedOut As Boolean)
 
-            Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, _
+            Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, _
                             Severity.Errore, _
                             Category.XmlSrv, _
                             "Begin sub XmlServices::LinkDownWaitProc")
@@ -417,7 +417,7 @@ Namespace Supervision.Listeners
 
                 End If
             End If
-            Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, _
+            Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, _
                             Severity.Errore, _
                             Category.XmlSrv, _
                             "End sub XmlServices::LinkDownWaitProc")
@@ -522,7 +522,7 @@ Namespace Supervision.Listeners
                 End If
             End If
 
-            Log_const.MyGLog.Add(LanralinCommon.Assembly.Telephony, _
+            Log_const.MyGLog.Add(AocCommon.Assembly.Telephony, _
                     Severity.Errore, _
                     Category.XmlSrv, _
                     "Using URL: " & result)

@@ -5,9 +5,9 @@ Imports System.Web.Services.Protocols
 
 Imports System.Xml.Serialization
 
-Imports LanralinCommon.Telephony.BusinessBaseComponents
-Imports LanralinCommon.Telephony.BCComponents
-Imports LanralinCommon
+Imports AocCommon.Telephony.BusinessBaseComponents
+Imports AocCommon.Telephony.BCComponents
+Imports AocCommon
 Imports PriritecExtentionCommon
 
 Imports Microsoft.Practices.EnterpriseLibrary.Common

@@ -3,8 +3,8 @@ Option Explicit On
 Imports System.Net
 Imports System.Threading
 Imports System.Web.Services.Protocols
-Imports LanralinCommon
-Imports LanralinCommon.Telephony
+Imports AocCommon
+Imports AocCommon.Telephony
 Imports ValtaZa.SupervisionService
 
 Namespace Supervision.Listeners

@@ -8,7 +8,7 @@ Imports System.Net
 Imports ValtaZa.Configuration
 Imports System.Web.Services.Protocols
 Imports ValtaZa.Web
-Imports LanralinCommon
+Imports AocCommon
 
 Namespace Supervision.Listeners
 Public Class PoolingRemoteListener
@@ -276,10 +276,10 @@ Public Class PoolingRemoteListener
                                 For Each supervisionDev As SupervisionService.Device In synchronizeResult.Devices
                                     Select Case supervisionDev.status
                                         Case SupervisionService.AlcDeviceStatus.ADDED
-                                            m_site.Devices.AddDevice(New ValtaZa.Device("", "", supervisionDev.number, m_site))
+                                            m_site.Devices.AddDevice(New Device("", "", supervisionDev.number, m_site))
                                         Case SupervisionService.AlcDeviceStatus.DELETED, SupervisionService.AlcDeviceStatus.MODIFIED
                                             Dim foundDevice As Boolean = False
-                                            For Each lanralinDev As ValtaZa.Device In m_site.Devices
+                                            For Each lanralinDev As Device In m_site.Devices
                                                 If lanralinDev.Number.Equals(supervisionDev.number) Then
                                                     If supervisionDev.status = SupervisionService.AlcDeviceStatus.DELETED Then
                                                         m_site.Devices.RemoveDevice(lanralinDev)
@@ -291,7 +291,7 @@ Public Class PoolingRemoteListener
                                                 End If
                                             Next
                                             If Not foundDevice And supervisionDev.status = SupervisionService.AlcDeviceStatus.MODIFIED Then
-                                                Dim newDevice As New ValtaZa.Device("", "", supervisionDev.number, m_site)
+                                                Dim newDevice As New Device("", "", supervisionDev.number, m_site)
                                                 m_site.Devices.AddDevice(newDevice)
                                                 m_site.Devices.DoDeviceModified(New DeviceEventArgs(newDevice))
                                             End If
@@ -302,7 +302,7 @@ Public Class PoolingRemoteListener
                             If (synchronizeResult.supervisions IsNot Nothing) Then
                                 For Each supervisionDev As ValtaZa.SupervisionService.Supervision In synchronizeResult.supervisions
                                     Dim foundDevice As Boolean = False
-                                    For Each lanralinDev As ValtaZa.Device In m_site.Devices
+                                    For Each lanralinDev As Device In m_site.Devices
                                         If lanralinDev.Number.Equals(supervisionDev.number) Then
                                             lanralinDev.UpdateDevice(supervisionDev)
                                             foundDevice = True
@@ -310,7 +310,7 @@ Public Class PoolingRemoteListener
                                         End If
                                     Next
                                     If Not foundDevice Then
-                                        m_site.Devices.AddDevice(New ValtaZa.Device("", "", supervisionDev.number, m_site))
+                                        m_site.Devices.AddDevice(New Device("", "", supervisionDev.number, m_site))
                                     End If
                                 Next
                             End If

@@ -1,7 +1,7 @@
 Option Explicit On 
 
 Imports System.Threading
-Imports LanralinCommon
+Imports AocCommon
 
 Namespace Supervision.Listeners
 ''' <summary>

@@ -1,0 +1,8 @@
+' Part of the stand-in of the PBX's XML API: the XmlMessaging operations.
+Public Class MessagingHandler
+    Private ReadOnly m_pbx As Pbx
+
+    Public Sub New(ByVal pbx As Pbx)
+        m_pbx = pbx
+    End Sub
+End Class

@@ -1,0 +1,8 @@
+' Part of the stand-in of the PBX's XML API: the XmlOxo operations.
+Public Class OxoHandler
+    Private ReadOnly m_pbx As Pbx
+
+    Public Sub New(ByVal pbx As Pbx)
+        m_pbx = pbx
+    End Sub
+End Class
