@@ -2,11 +2,24 @@ Imports System.IO
 Imports System.Threading
 Imports ValtaZa
 
-' The PBX stand-in, started once in this process on the port of the central services' local
-' node, and the sessions and lines the tests open on it.
+' The PBX stand-in, started once in this process (port PBX_TEST_PORT, default 8090), the central
+' services' data with the local node on that port and the remote one on the next, and the
+' sessions and lines the tests open on it.
 Friend Module TestPbx
-    Public Const Port As String = "8090"
+    Public ReadOnly Port As String = If(Environment.GetEnvironmentVariable("PBX_TEST_PORT"), "8090")
     Private m_server As OxoServer.PbxServer
+    Private m_centralServicesData As String
+
+    Public ReadOnly Property CentralServicesData As String
+        Get
+            If m_centralServicesData Is Nothing Then
+                m_centralServicesData = Path.Combine(Path.GetTempPath(), "centralservices-" & Port & ".xml")
+                File.WriteAllText(m_centralServicesData, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "centralservices.xml")) _
+                    .Replace("""8090""", """" & Port & """").Replace("""8091""", """" & (CInt(Port) + 1) & """"))
+            End If
+            Return m_centralServicesData
+        End Get
+    End Property
 
     Public ReadOnly Property Server As OxoServer.PbxServer
         Get
@@ -21,7 +34,7 @@ Friend Module TestPbx
     Public Function NewSession() As Session
         Dim unused As Object = Server
         Dim s As New Session
-        s.CentralServices = New AocCS.CaocCentralServices(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "centralservices.xml"))
+        s.CentralServices = New AocCS.CaocCentralServices(CentralServicesData)
         s.ExtensionItems.Hostname = "127.0.0.1"
         s.ExtensionItems.Port = Port
         s.ExtensionItems.PortType = 0
