@@ -2,7 +2,7 @@
 ' the event channel, is served by PbxServer itself).
 Imports ValtaZa.AppService
 
-Public Class AppHandler
+Partial Public Class AppHandler
     Private ReadOnly m_pbx As Pbx
 
     Public Sub New(ByVal pbx As Pbx)

@@ -1,5 +1,5 @@
 ' Part of the stand-in of the PBX's XML API: the XmlMessaging operations.
-Public Class MessagingHandler
+Partial Public Class MessagingHandler
     Private ReadOnly m_pbx As Pbx
 
     Public Sub New(ByVal pbx As Pbx)

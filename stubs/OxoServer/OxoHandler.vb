@@ -1,5 +1,5 @@
 ' Part of the stand-in of the PBX's XML API: the XmlOxo operations.
-Public Class OxoHandler
+Partial Public Class OxoHandler
     Private ReadOnly m_pbx As Pbx
 
     Public Sub New(ByVal pbx As Pbx)

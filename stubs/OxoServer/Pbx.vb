@@ -6,7 +6,7 @@ Imports System.Text
 Imports System.Xml
 Imports ValtaZa.PhoneService
 
-Public Class User
+Partial Public Class User
     Public Login As String
     Public Password As String
     Public Number As String
@@ -15,6 +15,17 @@ Public Class User
     Public VoiceMailPassword As String
     Public StaticState As New AlcStaticState()
     Public NomadNumber As String = ""
+    ' The user's side of each call on the line.
+    Public Calls As New List(Of PbxCall)
+End Class
+
+' One side of a call: the PBX's callRef, the other party's number, and the state on this side.
+Public Class PbxCall
+    Public Ref As Long
+    Public Party As String
+    Public State As CallState
+    Public Incoming As Boolean
+    Public Internal As Boolean
 End Class
 
 ' A session opened by a login; SubscribeId is the event channel it is attached to, or -1.
@@ -63,8 +74,10 @@ Public Class EventChannel
     End Sub
 End Class
 
-Public Class Pbx
+Partial Public Class Pbx
     Public ReadOnly Users As New List(Of User)
+    ' Raised after any change of a line's state (forward, DND, nomadic mode, calls).
+    Public Event LineChanged(ByVal user As User)
     Private ReadOnly m_sessions As New Dictionary(Of String, PbxSession)
     Private ReadOnly m_channels As New Dictionary(Of Long, EventChannel)
     Private m_lastId As Long
@@ -85,6 +98,10 @@ Public Class Pbx
             u.StaticState.forwardState.targetType = AlcForwardTargetType.NONE
             Users.Add(u)
         Next
+    End Sub
+
+    Public Sub OnLineChanged(ByVal user As User)
+        RaiseEvent LineChanged(user)
     End Sub
 
     Public Function NextId() As Long

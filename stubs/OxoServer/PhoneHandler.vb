@@ -2,7 +2,7 @@
 ' Each method has the name and parameters of the library's proxy method it answers.
 Imports ValtaZa.PhoneService
 
-Public Class PhoneHandler
+Partial Public Class PhoneHandler
     Public Const UnknownSession As Integer = 55
     Protected ReadOnly m_pbx As Pbx
 
@@ -71,6 +71,7 @@ Public Class PhoneHandler
 
     ' The new static state goes to the user's subscribed phone sessions.
     Protected Sub StaticStateChanged(ByVal user As User)
+        m_pbx.OnLineChanged(user)
         m_pbx.Notify(user, "phone", SoapCodec.Phone, "e_phoneStaticState", Function(s As PbxSession)
                                                                           Dim e As New PhoneStaticStateEvent()
                                                                           e.sessionId = s.Id
@@ -102,6 +103,7 @@ Public Class PhoneHandler
         If homeNumber = "" AndAlso user.NomadNumber = "" Then Return Status(3, "Not in nomadic mode")
         If homeNumber = user.Number Then Return Status(4, "Home number is the line itself")
         user.NomadNumber = homeNumber
+        m_pbx.OnLineChanged(user)
         m_pbx.Notify(user, "phone", SoapCodec.Phone, "e_nomadeState", Function(s As PbxSession)
                                                                      Dim e As New NomadeStateEvent()
                                                                      e.sessionId = s.Id

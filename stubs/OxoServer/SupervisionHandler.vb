@@ -1,5 +1,5 @@
 ' Part of the stand-in of the PBX's XML API: the XmlSupervision operations.
-Public Class SupervisionHandler
+Partial Public Class SupervisionHandler
     Private ReadOnly m_pbx As Pbx
 
     Public Sub New(ByVal pbx As Pbx)

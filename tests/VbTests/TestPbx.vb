@@ -26,15 +26,22 @@ Friend Module TestPbx
             If m_server Is Nothing Then
                 m_server = New OxoServer.PbxServer(CInt(Port), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "users.xml"))
                 m_server.Start()
+                If Environment.GetEnvironmentVariable("PBX_TEST_TRACE") IsNot Nothing Then System.Diagnostics.Trace.Listeners.Add(New System.Diagnostics.ConsoleTraceListener())
             End If
             Return m_server
         End Get
     End Property
 
-    Public Function NewSession() As Session
+    ' A session whose central services report that PBX release (the sample data's when 0).
+    Public Function NewSession(Optional ByVal release As Integer = 0) As Session
         Dim unused As Object = Server
         Dim s As New Session
-        s.CentralServices = New AocCS.CaocCentralServices(CentralServicesData)
+        Dim data As String = CentralServicesData
+        If release <> 0 Then
+            data = Path.Combine(Path.GetTempPath(), "centralservices-" & Port & "-" & release & ".xml")
+            File.WriteAllText(data, File.ReadAllText(CentralServicesData).Replace("release=""700""", "release=""" & release & """"))
+        End If
+        s.CentralServices = New AocCS.CaocCentralServices(data)
         s.ExtensionItems.Hostname = "127.0.0.1"
         s.ExtensionItems.Port = Port
         s.ExtensionItems.PortType = 0
@@ -44,9 +51,9 @@ Friend Module TestPbx
     End Function
 
     ' Logs a line in on a new session.
-    Public Function Line(ByVal login As String, ByVal password As String) As ExtensionItem
+    Public Function Line(ByVal login As String, ByVal password As String, Optional ByVal release As Integer = 0) As ExtensionItem
         Dim ext As ExtensionItem = Nothing
-        NewSession().ExtensionItems.Add(login, password, ext)
+        NewSession(release).ExtensionItems.Add(login, password, ext)
         Return ext
     End Function
 
