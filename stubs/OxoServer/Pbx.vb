@@ -15,6 +15,8 @@ Partial Public Class User
     Public VoiceMailPassword As String
     Public StaticState As New AlcStaticState()
     Public NomadNumber As String = ""
+    ' The service state the line reports when a session subscribes.
+    Public OutOfService As Boolean
     ' The user's side of each call on the line.
     Public Calls As New List(Of PbxCall)
 End Class

@@ -47,6 +47,7 @@ Partial Public Class PhoneHandler
         Dim state As New PhoneStaticStateEvent2()
         state.sessionId = session.Id
         state.content = New AlcStaticState2()
+        state.content.outOfServiceLogic = session.User.OutOfService
         m_pbx.Send(session, SoapCodec.Phone, "e_phoneStaticState2", state)
         Return Status(0, "OK")
     End Function

@@ -20,6 +20,12 @@ Public Class MonitoringTests
         Return events
     End Function
 
+    Private Shared Function Count(ByVal events As List(Of String), ByVal text As String) As Integer
+        SyncLock events
+            Return events.FindAll(Function(e) e = text).Count
+        End SyncLock
+    End Function
+
     <Fact>
     Public Sub MonitorGoesInServiceByTheStateEventFromRelease600AndStopLogsOut()
         Dim ext As ExtensionItem = TestPbx.Line("alice", "1111")
@@ -30,6 +36,47 @@ Public Class MonitoringTests
         ext.MonitorStop()
         Assert.Contains("MonitoringStop", events)
         Assert.Null(TestPbx.Server.Pbx.Session(sessionId))
+    End Sub
+
+    <Fact>
+    Public Sub BelowRelease600TheLineIsInServiceWithoutTheStateEvent()
+        TestPbx.Server.Pbx.UserByLogin("carol").OutOfService = True
+        Try
+            Dim newer As List(Of String) = Monitored(TestPbx.Line("carol", "3333"))
+            Dim older As List(Of String) = Monitored(TestPbx.Line("carol", "3333", 500))
+            Assert.Contains("PropConnectionState=StateInService", older)
+            Threading.Thread.Sleep(500)
+            Assert.DoesNotContain("PropConnectionState=StateInService", newer)
+        Finally
+            TestPbx.Server.Pbx.UserByLogin("carol").OutOfService = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SessionsAreReusedAndAForgottenOneLogsInAgain()
+        Dim first As ExtensionItem = TestPbx.Line("bob", "2222")
+        Dim known As String = first.session.SessionID
+        Dim reused As ExtensionItem = Nothing
+        TestPbx.NewSession().ExtensionItems.Add("bob", "2222", reused, known)
+        Assert.Equal(known, reused.session.SessionID)
+
+        ' The PBX forgets the session: the subscription answers 55 and the line logs in again.
+        TestPbx.Server.Pbx.CloseSession(known)
+        Dim events As List(Of String) = Monitored(reused)
+        Assert.NotEqual(known, reused.session.SessionID)
+        Assert.NotNull(TestPbx.Server.Pbx.Session(reused.session.SessionID))
+        reused.MonitorStop()
+    End Sub
+
+    <Fact>
+    Public Sub ALostEventStreamStopsMonitoringAndSubscribesAgain()
+        Dim ext As ExtensionItem = TestPbx.Line("alice", "1111")
+        Dim events As List(Of String) = Monitored(ext)
+        TestPbx.Server.Pbx.DropEventChannels()
+        Assert.True(TestPbx.WaitFor(Function() events.Contains("MonitoringStop")))
+        ' The library waits 30 seconds before it subscribes again.
+        Assert.True(TestPbx.WaitFor(Function() Count(events, "Monitoring") = 2, 40))
+        ext.MonitorStop()
     End Sub
 
 End Class

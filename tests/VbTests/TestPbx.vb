@@ -57,9 +57,9 @@ Friend Module TestPbx
         Return ext
     End Function
 
-    ' Waits up to five seconds for a condition that an event sets.
-    Public Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim limit As DateTime = DateTime.Now.AddSeconds(5)
+    ' Waits for a condition that an event sets, five seconds unless told.
+    Public Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 5) As Boolean
+        Dim limit As DateTime = DateTime.Now.AddSeconds(seconds)
         Do Until condition()
             If DateTime.Now > limit Then Return False
             Thread.Sleep(20)
