@@ -42,7 +42,7 @@ Public Class AocConfig
         LineName = PreferredLineName
         ' PreferredLine is -1 when no preferred line name is stored, otherwise 1, matching the
         ' single line reported by LineCount.
-        If (PreferredLineName.Length = 0) Then
+        If (Len(PreferredLineName) = 0) Then
             PreferredLine = -1
         Else
             PreferredLine = 1
