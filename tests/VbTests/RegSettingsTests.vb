@@ -89,6 +89,7 @@ Public Class RegSettingsTests
         Assert.Equal(7L, reg.GetDwordRegistryValue(HKLM, path, "CurrentID"))
         Assert.Equal(-1L, reg.GetDwordRegistryValue(HKLM, path, "NoSuchValue"))
         Assert.Equal(-1L, reg.GetDwordRegistryValue(HKLM, path & "\NoSuchKey", "CurrentID"))
+        Registry.LocalMachine.OpenSubKey(path, True).DeleteValue("CurrentID")
     End Sub
 
 End Class
