@@ -242,7 +242,6 @@ Public Class ExtensionItem
     Private m_ToBeTranslateAddress As Address
 	<DispId(11)> Public Property TranslateOption() As Short
 		Get
-			mvarTranslateOption = 0
 			TranslateOption = mvarTranslateOption
 		End Get
 		Set(Value As Short)

@@ -68,7 +68,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 #Region " Import DLLs "
 
     ' API functions
-    Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByVal phkResult As Integer) As Integer
+    Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
     Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
     Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As Integer
     Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As Long) As Long
