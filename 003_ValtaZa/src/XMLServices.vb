@@ -604,7 +604,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As OxoService.OXOGlobalPropertiesResult = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso _
+            If Not (m_OxoService Is Nothing) AndAlso _
                (Not sessionId Is Nothing) AndAlso (sessionId.Length <> 0) Then
 
                 RetVal = m_OxoService.getOXOGlobalProperties(sessionId)
@@ -621,7 +621,7 @@ Imports ValtaZa.Configuration
 
         Try
 
-            If (m_OxoService Is Nothing) AndAlso _
+            If Not (m_OxoService Is Nothing) AndAlso _
                (Not remoteTime Is Nothing) AndAlso (remoteTime.Length <> 0) Then
 
                 RetVal = m_OxoService.getOXOTime(CDate(remoteTime))
@@ -661,7 +661,7 @@ Imports ValtaZa.Configuration
         Try
             ' Set properties is a operation on the web server, not allowed for those direct SPC level like the configurators.
 
-            If (m_OxoService Is Nothing) AndAlso _
+            If Not (m_OxoService Is Nothing) AndAlso _
                Not invoke Is Nothing Then
 
                 RetVal = m_OxoService.setOXOGlobalProperties(invoke)
@@ -677,7 +677,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As OxoService.AdminStatus = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso _
+            If Not (m_OxoService Is Nothing) AndAlso _
                 (Not invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
@@ -1886,7 +1886,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.AlcStatus = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID
@@ -1911,7 +1911,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.AlcStatus = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID
@@ -1936,7 +1936,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.AlcStatus = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID
@@ -1961,7 +1961,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.PhoneBookResult = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID
@@ -2000,7 +2000,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.AlcStatus = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID
@@ -2025,7 +2025,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.CallLogResult = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID
@@ -2050,7 +2050,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.AlcStatus = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID
@@ -2075,7 +2075,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As PhoneService.AlcStatus = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso Not (invoke Is Nothing) Then
+            If Not (m_PhoneService Is Nothing) AndAlso Not (invoke Is Nothing) Then
                 If invoke.sessionId Is Nothing Then
                     If (SessionID IsNot Nothing) AndAlso (SessionID.Length <> 0) Then
                         invoke.sessionId = SessionID

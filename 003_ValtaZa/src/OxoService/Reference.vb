@@ -605,6 +605,11 @@ Namespace OxoService
     ''' </summary>
     <System.Xml.Serialization.SoapTypeAttribute("OXOGlobalProperties", "xmlapi.lormevan.com/oxo/types")> _
     Public Class OXOGlobalProperties
+
+        ''' <summary>
+        ''' The system's name, as its administrator set it.
+        ''' </summary>
+        Public systemName As String
     End Class
 
     <System.Xml.Serialization.SoapTypeAttribute("OXOGlobalPropertiesInvoke", "xmlapi.lormevan.com/oxo/types")> _
