@@ -70,7 +70,8 @@ Public Class ForwardTests
         ext.Forward(&H1, "100", 0)
         ext.Forward(&H1, "100", 0)
         ext.DND = False
-        Assert.True(TestPbx.WaitFor(Function() events.FindAll(Function(e) e = "PropOnTextForward=").Count = 3))
+        Assert.True(TestPbx.WaitFor(Function() events.FindAll(Function(e) e = "PropOnTextForward=").Count >= 3))
+        Assert.Equal(3, events.FindAll(Function(e) e = "PropOnTextForward=").Count)
         Assert.Equal(1, events.FindAll(Function(e) e = "PropUncondForward=100").Count)
         Assert.DoesNotContain("PropDND=0", events)
         ext.Forward(&H0, "", 0)

@@ -42,6 +42,9 @@ Public Class IpPhoneTests
             api.Dispose()
         Next
         Registry.CurrentUser.DeleteSubKeyTree("Software\Lormevan\TSpi_CSTA", False)
+        SyncLock TestPbx.Server.Pbx
+            TestPbx.Server.Pbx.Users.Remove(TestPbx.Server.Pbx.UserByLogin(IpLogin))
+        End SyncLock
         audibitlib.HandSet.Present = False
         Environment.SetEnvironmentVariable("WINDIR", Nothing)
         If m_windir IsNot Nothing Then Directory.Delete(m_windir, True)
