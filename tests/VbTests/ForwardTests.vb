@@ -34,8 +34,14 @@ Public Class ForwardTests
         ext.GetForwardStateByEvent()
         Assert.Equal(New String() {"PropDND=0", "PropOnDelayForward=102"}, events.ToArray())
 
+        ext.OnBusyForward = "101"
+        Assert.True(TestPbx.WaitFor(Function() ext.OnBusyForward = "101" AndAlso ext.OnDelayForward = ""))
+        Assert.Contains("PropOnBusyForward=101", events)
+        ext.OnTextForward = "Back at 2"
+        Assert.True(TestPbx.WaitFor(Function() events.Contains("PropOnTextForward=Back at 2") AndAlso ext.OnBusyForward = ""))
+
         ext.OnDelayForward = ""
-        Assert.True(TestPbx.WaitFor(Function() Not ext.DND AndAlso ext.OnDelayForward = ""))
+        Assert.True(TestPbx.WaitFor(Function() Not ext.DND AndAlso ext.OnTextForward = ""))
         Assert.Equal("NO_FORWARD  0 NONE", PbxForward("alice"))
         Assert.Null(Registry.CurrentUser.OpenSubKey("Software\Lormevan\4902\ValtaZa\Settings\alice").GetValue("OnDelayForward"))
         ext.MonitorStop()
