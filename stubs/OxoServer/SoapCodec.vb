@@ -157,8 +157,32 @@ Public Class SoapCodec
 
     ' An event of the event channel: the answer of the proxy's event method of that name (as
     ' e_callState), whose wrapper prefix is renamed to one that no other prefix starts with.
+    ' A document method's event (e_Supervisions) is its return element in a <name>Response
+    ' wrapper of the service's namespace (prefix ns1), with the fields of its literal types under
+    ' the prefix t: HandleXml drops ns1 and moves unprefixed fields out of their namespace.
     Public Function EventMessage(ByVal name As String, ByVal value As Object) As String
+        If m_byAction.ContainsKey(name) Then Return DocumentEvent(m_byAction(name), value)
         Return WriteResponse(m_byElement(name), value).Replace("xmlns:q1=", "xmlns:ns1=").Replace("q1:", "ns1:")
+    End Function
+
+    Private Function DocumentEvent(ByVal mi As MethodInfo, ByVal value As Object) As String
+        Dim service As String = CType(Attribute.GetCustomAttribute(m_proxy, GetType(System.Web.Services.WebServiceBindingAttribute)), System.Web.Services.WebServiceBindingAttribute).Namespace
+        Dim serializer As XmlSerializer
+        SyncLock m_serializers
+            If Not m_serializers.ContainsKey(mi.Name) Then
+                Dim member As New XmlReflectionMember()
+                member.MemberName = mi.Name & "Result"
+                member.MemberType = mi.ReturnType
+                member.XmlAttributes = New XmlAttributes(mi.ReturnParameter)
+                Dim mapping As XmlMembersMapping = New XmlReflectionImporter().ImportMembersMapping(mi.Name & "Response", service, New XmlReflectionMember() {member}, True)
+                m_serializers(mi.Name) = XmlSerializer.FromMappings(New XmlMapping() {mapping})(0)
+            End If
+            serializer = m_serializers(mi.Name)
+        End SyncLock
+        Dim prefixes As New XmlSerializerNamespaces()
+        prefixes.Add("ns1", service)
+        prefixes.Add("t", DocOf(mi).ResponseNamespace)
+        Return Envelope(Sub(w As XmlWriter) serializer.Serialize(w, New Object() {value}, prefixes))
     End Function
 
     Public Shared ReadOnly App As New SoapCodec(GetType(ValtaZa.AppService.XmlAppService))

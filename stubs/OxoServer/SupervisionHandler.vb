@@ -4,5 +4,6 @@ Partial Public Class SupervisionHandler
 
     Public Sub New(ByVal pbx As Pbx)
         m_pbx = pbx
+        AddHandler pbx.LineChanged, AddressOf OnLineChanged
     End Sub
 End Class
