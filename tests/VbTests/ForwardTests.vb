@@ -19,7 +19,7 @@ Public Class ForwardTests
         Assert.Equal("101", ext.UncondForward)
         ext.DND = True
         Assert.True(TestPbx.WaitFor(Function() ext.DND))
-        Assert.Contains("PropDND=0", events)
+        Assert.Contains("PropDND=0", events.ToArray())
 
         ext.FwdDelay = 15
         ext.OnDelayForward = "102"
@@ -36,7 +36,7 @@ Public Class ForwardTests
 
         ext.OnBusyForward = "101"
         Assert.True(TestPbx.WaitFor(Function() ext.OnBusyForward = "101" AndAlso ext.OnDelayForward = ""))
-        Assert.Contains("PropOnBusyForward=101", events)
+        Assert.Contains("PropOnBusyForward=101", events.ToArray())
         ext.OnTextForward = "Back at 2"
         Assert.True(TestPbx.WaitFor(Function() events.Contains("PropOnTextForward=Back at 2") AndAlso ext.OnBusyForward = ""))
 
@@ -79,7 +79,7 @@ Public Class ForwardTests
         Assert.True(TestPbx.WaitFor(Function() events.FindAll(Function(e) e = "PropOnTextForward=").Count >= 3))
         Assert.Equal(3, events.FindAll(Function(e) e = "PropOnTextForward=").Count)
         Assert.Equal(1, events.FindAll(Function(e) e = "PropUncondForward=100").Count)
-        Assert.DoesNotContain("PropDND=0", events)
+        Assert.DoesNotContain("PropDND=0", events.ToArray())
         ext.Forward(&H0, "", 0)
         Assert.True(TestPbx.WaitFor(Function() events.Contains("PropUncondForward=")))
         ext.MonitorStop()

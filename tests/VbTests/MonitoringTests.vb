@@ -34,7 +34,7 @@ Public Class MonitoringTests
         Dim sessionId As String = ext.session.SessionID
         Assert.NotNull(TestPbx.Server.Pbx.Session(sessionId))
         ext.MonitorStop()
-        Assert.Contains("MonitoringStop", events)
+        Assert.Contains("MonitoringStop", events.ToArray())
         Assert.Null(TestPbx.Server.Pbx.Session(sessionId))
     End Sub
 
@@ -44,9 +44,9 @@ Public Class MonitoringTests
         Try
             Dim newer As List(Of String) = Monitored(TestPbx.Line("carol", "3333"))
             Dim older As List(Of String) = Monitored(TestPbx.Line("carol", "3333", 500))
-            Assert.Contains("PropConnectionState=StateInService", older)
+            Assert.Contains("PropConnectionState=StateInService", older.ToArray())
             Threading.Thread.Sleep(500)
-            Assert.DoesNotContain("PropConnectionState=StateInService", newer)
+            Assert.DoesNotContain("PropConnectionState=StateInService", newer.ToArray())
         Finally
             TestPbx.Server.Pbx.UserByLogin("carol").OutOfService = False
         End Try
