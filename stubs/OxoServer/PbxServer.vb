@@ -20,6 +20,7 @@ Public Class PbxServer
 
     Public Sub New(ByVal port As Integer, ByVal dataFile As String)
         Pbx = New Pbx(dataFile)
+        Pbx.OpenMailboxes("http://127.0.0.1:" & port, dataFile)
         m_listener.Prefixes.Add("http://127.0.0.1:" & port & BasePath)
         AddService("XmlApp", SoapCodec.App, New AppHandler(Pbx))
         AddService("XmlPhone", SoapCodec.Phone, New PhoneHandler(Pbx))
