@@ -315,13 +315,14 @@ Public Class MailBoxItems
         Dim msgHeader As ValtaZa.MessagingService.IMMsgHeader = Nothing
         Dim mbItem As MailBoxItem = Nothing
 
-        ' First pass: known ids get their header refreshed and new ids are added, which raises
-        ' Added.
+        ' First pass: known ids get their header refreshed, which raises Modified, and new ids
+        ' are added, which raises Added.
         If (msgHeaders IsNot Nothing) Then
             For Each msgHeader In msgHeaders
                 mbItem = ItemFromMsgId(msgHeader.msgId)
                 If Not mbItem Is Nothing Then
                     mbItem.MsgHeader = msgHeader
+                    RaiseEvent Modified(mbItem)
                 Else
                     Me.Add(msgHeader)
                 End If

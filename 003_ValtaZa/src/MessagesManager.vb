@@ -271,7 +271,7 @@ Public Class MessagesManager
     <System.Runtime.InteropServices.DispId(8)> _
     Public Function NotifyVoiceMail(ByVal eMailAddress As String, ByVal options As NotifyOptions) As MessagingResult
         Dim ret As MessagingService.AlcStatus = Nothing
-        Dim _options As MessagingService.NotifyVoiceMailOptions = Nothing
+        Dim _options As New MessagingService.NotifyVoiceMailOptions
         Try
             ' If options is Nothing, this throws and no notification request is sent.
             options.GetBase(_options)

@@ -638,7 +638,7 @@ Imports ValtaZa.Configuration
         Dim RetVal As OxoService.OXOuserProfileResult = Nothing
 
         Try
-            If (m_OxoService Is Nothing) AndAlso _
+            If Not (m_OxoService Is Nothing) AndAlso _
                (Not loginName Is Nothing) AndAlso (loginName.Length <> 0) AndAlso _
                 (Not SessionID Is Nothing) AndAlso (SessionID.Length <> 0) Then
 
