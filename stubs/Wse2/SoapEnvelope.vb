@@ -10,6 +10,36 @@ Public Class SoapEnvelope
     Private Const SoapNs As String = "http://schemas.xmlsoap.org/soap/envelope/"
     Private Const EncodingNs As String = "http://schemas.xmlsoap.org/soap/encoding/"
 
+    ' One serializer for each body type, made once: Mono compiles each new one.
+    Private Shared ReadOnly m_serializers As New System.Collections.Generic.Dictionary(Of Type, XmlSerializer)
+    Private Shared ReadOnly m_encodings As New System.Collections.Generic.Dictionary(Of Type, String)
+
+    ' Types marked SoapType are SOAP-encoded, one part with no wrapper element: the part is the
+    ' Body's first element. Other types (XmlType, literal) are read by a plain XmlSerializer.
+    Private Shared Function Serializer(ByVal bodyType As Type, ByVal defaultNamespace As String) As XmlSerializer
+        SyncLock m_serializers
+            If Not m_serializers.ContainsKey(bodyType) Then
+                Dim itemType As Type = bodyType
+                If bodyType.IsArray Then
+                    itemType = bodyType.GetElementType()
+                End If
+                If Not itemType.IsDefined(GetType(SoapTypeAttribute), False) Then
+                    m_serializers(bodyType) = New XmlSerializer(bodyType, defaultNamespace)
+                    m_encodings(bodyType) = Nothing
+                Else
+                    Dim member As New XmlReflectionMember
+                    member.MemberName = bodyType.Name
+                    member.MemberType = bodyType
+                    Dim mapping As XmlMembersMapping = New SoapReflectionImporter(defaultNamespace).ImportMembersMapping( _
+                        bodyType.Name, defaultNamespace, New XmlReflectionMember() {member}, False, False, False)
+                    m_serializers(bodyType) = XmlSerializer.FromMappings(New XmlMapping() {mapping})(0)
+                    m_encodings(bodyType) = EncodingNs
+                End If
+            End If
+            Return m_serializers(bodyType)
+        End SyncLock
+    End Function
+
     ' A new envelope holds an empty Body.
     Public Sub New()
         MyBase.New()
@@ -34,23 +64,9 @@ Public Class SoapEnvelope
         reader.Read()
         reader.MoveToContent()
 
-        Dim itemType As Type = bodyType
-        If bodyType.IsArray Then
-            itemType = bodyType.GetElementType()
-        End If
-        If Not itemType.IsDefined(GetType(SoapTypeAttribute), False) Then
-            Return New XmlSerializer(bodyType, defaultNamespace).Deserialize(reader)
-        End If
-
-        ' One part, with no wrapper element: the part is the Body's first element
-        Dim member As New XmlReflectionMember
-        member.MemberName = bodyType.Name
-        member.MemberType = bodyType
-        Dim mapping As XmlMembersMapping = New SoapReflectionImporter(defaultNamespace).ImportMembersMapping( _
-            bodyType.Name, defaultNamespace, New XmlReflectionMember() {member}, False, False, False)
-        Dim serializer As XmlSerializer = XmlSerializer.FromMappings(New XmlMapping() {mapping})(0)
-        Dim parts() As Object = CType(serializer.Deserialize(reader, EncodingNs), Object())
-        Return parts(0)
+        Dim result As Object = Serializer(bodyType, defaultNamespace).Deserialize(reader, m_encodings(bodyType))
+        If m_encodings(bodyType) Is Nothing Then Return result
+        Return CType(result, Object())(0)
     End Function
 
 End Class
