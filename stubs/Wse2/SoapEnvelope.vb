@@ -9,6 +9,7 @@ Public Class SoapEnvelope
 
     Private Const SoapNs As String = "http://schemas.xmlsoap.org/soap/envelope/"
     Private Const EncodingNs As String = "http://schemas.xmlsoap.org/soap/encoding/"
+    Private Shared ReadOnly m_serializers As New System.Collections.Generic.Dictionary(Of String, XmlSerializer)
 
     ' A new envelope holds an empty Body.
     Public Sub New()
@@ -42,13 +43,20 @@ Public Class SoapEnvelope
             Return New XmlSerializer(bodyType, defaultNamespace).Deserialize(reader)
         End If
 
-        ' One part, with no wrapper element: the part is the Body's first element
-        Dim member As New XmlReflectionMember
-        member.MemberName = bodyType.Name
-        member.MemberType = bodyType
-        Dim mapping As XmlMembersMapping = New SoapReflectionImporter(defaultNamespace).ImportMembersMapping( _
-            bodyType.Name, defaultNamespace, New XmlReflectionMember() {member}, False, False, False)
-        Dim serializer As XmlSerializer = XmlSerializer.FromMappings(New XmlMapping() {mapping})(0)
+        ' One part, with no wrapper element: the part is the Body's first element. Building the
+        ' serializer takes far longer than reading, so each is built once.
+        Dim serializer As XmlSerializer = Nothing
+        SyncLock m_serializers
+            If Not m_serializers.TryGetValue(bodyType.FullName & " " & defaultNamespace, serializer) Then
+                Dim member As New XmlReflectionMember
+                member.MemberName = bodyType.Name
+                member.MemberType = bodyType
+                Dim mapping As XmlMembersMapping = New SoapReflectionImporter(defaultNamespace).ImportMembersMapping( _
+                    bodyType.Name, defaultNamespace, New XmlReflectionMember() {member}, False, False, False)
+                serializer = XmlSerializer.FromMappings(New XmlMapping() {mapping})(0)
+                m_serializers(bodyType.FullName & " " & defaultNamespace) = serializer
+            End If
+        End SyncLock
         Dim parts() As Object = CType(serializer.Deserialize(reader, EncodingNs), Object())
         Return parts(0)
     End Function
