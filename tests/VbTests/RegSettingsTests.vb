@@ -89,6 +89,10 @@ Public Class RegSettingsTests
         Assert.Equal(7L, reg.GetDwordRegistryValue(HKLM, path, "CurrentID"))
         Assert.Equal(-1L, reg.GetDwordRegistryValue(HKLM, path, "NoSuchValue"))
         Assert.Equal(-1L, reg.GetDwordRegistryValue(HKLM, path & "\NoSuchKey", "CurrentID"))
+        ' A current location with no Location key would break number translation in later tests
+        Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(path, True)
+            key.DeleteValue("CurrentID")
+        End Using
     End Sub
 
 End Class
