@@ -1184,7 +1184,8 @@ Public Class ExtensionItem
                         ' An item is force-released when its callRef is absent, and its
                         ' consultation call is released when that callRef is absent. The item is
                         ' removed only when both are absent, so a main call that ended while its
-                        ' consultation goes on keeps its item.
+                        ' consultation goes on keeps its item. An item not yet bound (CallID -1,
+                        ' just added by MakeCall) waits for its call, as with an empty list.
                         For Each CurCallItem In CallItems
                             Dim FlagIsPresent As Boolean = False
                             Dim FlagIsPresentConsult As Boolean = False
@@ -1207,7 +1208,7 @@ Public Class ExtensionItem
                                 If FlagIsPresentConsult = False AndAlso Not CurCallItem.AssociatedConsultationCall Is Nothing Then
                                     CurCallItem.CallItem_Released(True, CallState.unknown) 'Force a release of the call item
                                 End If
-                                If FlagIsPresent = False Then
+                                If FlagIsPresent = False AndAlso CurCallItem.CallID <> -1 Then
                                     CurCallItem.CallItem_Released(False, CallState.unknown) 'Force a release of the call item
                                     If FlagIsPresentConsult = False Then
                                         ToRemoveCollection.Add(CurCallItem)

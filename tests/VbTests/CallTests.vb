@@ -217,15 +217,17 @@ Public Class CallTests
         Send("alice", "e_callState", List(Entry(9101, "102", CallState.ringingIncoming), Entry(9102, "", CallState.ringingIncoming)))
         Assert.True(TestPbx.WaitFor(Function() alice.CallItems.Count = 2 AndAlso alice.CallItems("1").State = States.CallStateAlerting))
         Assert.Equal(9101L, alice.CallItems("1").CallID)
-        ' No list: the bound items go, the unbound one stays
-        Send("alice", "e_callState", List(Nothing))
+        ' A shorter list: the call gone from it goes, the item not yet bound stays
+        Send("alice", "e_callState", List(Entry(9102, "", CallState.ringingIncoming)))
         Assert.True(TestPbx.WaitFor(Function() alice.CallItems.Count = 1))
         Assert.Same(unbound, alice.CallItems("0"))
+        Assert.Equal(States.CallStateNone, unbound.State)
         ' A call in init binds the item not yet bound
         Send("alice", "e_callState", List(Entry(9103, "", CallState.init)))
         Assert.True(TestPbx.WaitFor(Function() unbound.State = States.CallStateInit))
         Assert.Equal(9103L, unbound.CallID)
-        Send("alice", "e_callState", List())
+        ' No list: the bound items go
+        Send("alice", "e_callState", List(Nothing))
         Assert.True(Idle(alice))
         [Stop](alice)
     End Sub
