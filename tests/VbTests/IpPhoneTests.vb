@@ -310,7 +310,7 @@ Public Class IpPhoneTests
         Assert.Equal({"Line " & IpLogin, "N/A" & vbCrLf & "  N/A - 0x862  (4)"}, MessageBoxOf(Sub() ext.IPAPI.DisplayError(146)))
     End Sub
 
-    <Fact(Skip:="needs the PBX stand-in's call handling (makeCall, takeCall, clearCall and the call events)")>
+    <Fact>
     Public Sub HookOffAnswersTheRingingCallAndHookOnClearsIt()
         audibitlib.HandSet.Present = True
         Dim ip As ExtensionItem = TestPbx.Line(IpLogin, "4444")
