@@ -19,6 +19,13 @@ Partial Public Class User
     Public OutOfService As Boolean
     ' The user's side of each call on the line.
     Public Calls As New List(Of PbxCall)
+
+    ' A new line has no forward.
+    Public Sub New()
+        StaticState.forwardState = New AlcForwardState()
+        StaticState.forwardState.type = AlcForwardType.NO_FORWARD
+        StaticState.forwardState.targetType = AlcForwardTargetType.NONE
+    End Sub
 End Class
 
 ' One side of a call: the PBX's callRef, the other party's number, and the state on this side.
@@ -95,9 +102,6 @@ Partial Public Class Pbx
             u.Name = node.GetAttribute("name")
             u.VoiceMailNumber = node.GetAttribute("vmNumber")
             u.VoiceMailPassword = node.GetAttribute("vmPassword")
-            u.StaticState.forwardState = New AlcForwardState()
-            u.StaticState.forwardState.type = AlcForwardType.NO_FORWARD
-            u.StaticState.forwardState.targetType = AlcForwardTargetType.NONE
             Users.Add(u)
         Next
     End Sub
