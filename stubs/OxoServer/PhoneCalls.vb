@@ -48,11 +48,6 @@ Partial Public Class PhoneHandler
     Private ReadOnly m_sentCapabilities As New Dictionary(Of PbxCall, Long)
 
 #Region " Call model "
-    Private Function LineOf(ByVal sessionId As String) As User
-        Dim session As PbxSession = m_pbx.Session(sessionId)
-        Return If(session Is Nothing, Nothing, session.User)
-    End Function
-
     Private Shared Function SideOf(ByVal line As User, ByVal callRef As Long) As PbxCall
         Return line.Calls.Find(Function(c) c.Ref = callRef)
     End Function
@@ -320,7 +315,7 @@ Partial Public Class PhoneHandler
 #Region " Call commands "
     Public Function makeCall(ByVal invoke As MakeCallInvoke) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim target As User = m_pbx.UserByNumber(invoke.callee)
         If target Is Nothing OrElse target Is line Then Return Status(NotObtainable, "Number not obtainable")
         ' A call made during a call is a consultation: the first call waits on hold
@@ -331,44 +326,44 @@ Partial Public Class PhoneHandler
 
     Public Function takeCall(ByVal invoke As TakeCallInvoke) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Take(line, SideOf(line, invoke.callRef))
     End Function
 
     Public Function takeCurrentCall(ByVal sessionId As String) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Take(line, Current(line))
     End Function
 
     Public Function clearCall(ByVal invoke As ClearCallInvoke) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Clear(SideOf(line, invoke.callRef))
     End Function
 
     Public Function clearCurrentCall(ByVal sessionId As String) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Clear(Current(line))
     End Function
 
     Public Function holdCall(ByVal invoke As HoldCallInvoke) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Hold(SideOf(line, invoke.callRef))
     End Function
 
     Public Function holdCurrentCall(ByVal sessionId As String) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Hold(Current(line))
     End Function
 
     ' The active call ends and the held one is taken back.
     Public Function reconnectCall(ByVal invoke As ReconnectCall) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim held As PbxCall = SideOf(line, invoke.heldCall)
         If SideOf(line, invoke.activeCall) Is Nothing OrElse held Is Nothing OrElse held.State <> CallState.held Then Return Status(NoSuchCall, "No calls to reconnect")
         Release(SideOf(line, invoke.activeCall), CallCause.none)
@@ -377,26 +372,26 @@ Partial Public Class PhoneHandler
 
     Public Function conferenceCall(ByVal invoke As ConferenceCallInvoke) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Conference(SideOf(line, invoke.activeCall), SideOf(line, invoke.heldCall))
     End Function
 
     Public Function conferenceCurrentCall(ByVal sessionId As String) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Conference(LastIn(line, CallState.active), LastIn(line, CallState.held))
     End Function
 
     Public Function transferCall(ByVal invoke As TransferCallInvoke) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Return Transfer(line, SideOf(line, invoke.activeCall), SideOf(line, invoke.heldCall), invoke.toVM)
     End Function
 
     ' The current call and the held one; to voice mail, a call alone goes to the line's own mailbox.
     Public Function transferCurrentCall(ByVal sessionId As String, ByVal toVM As Boolean) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim c As PbxCall = Current(line)
         Dim held As PbxCall = LastIn(line, CallState.held)
         If toVM AndAlso c IsNot Nothing AndAlso (held Is Nothing OrElse held Is c) Then
@@ -411,7 +406,7 @@ Partial Public Class PhoneHandler
     ' The current call's far side rings the number (or goes to its voice mail); the line leaves.
     Public Function blindTransferCurrentCall(ByVal invoke As BlindTransferCurrentCall) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim target As User = m_pbx.UserByNumber(invoke.number)
         If target Is Nothing Then Return Status(NotObtainable, "Number not obtainable")
         Dim c As PbxCall = Current(line)
@@ -429,7 +424,7 @@ Partial Public Class PhoneHandler
     ' A call ringing at the line is sent on to the number.
     Public Function deflectCall(ByVal invoke As DeflectCall) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim target As User = m_pbx.UserByNumber(invoke.number)
         If target Is Nothing OrElse target Is line Then Return Status(NotObtainable, "Number not obtainable")
         Dim side As PbxCall = SideOf(line, invoke.callRef)
@@ -444,7 +439,7 @@ Partial Public Class PhoneHandler
     ' line is free.
     Public Function invokeCallBackDuringCall(ByVal sessionId As String) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim c As PbxCall = Current(line)
         If c Is Nothing OrElse c.State <> CallState.ringingOutgoing Then Return Status(NoSuchCall, "No call to call back")
         Dim called As User = m_pbx.Owner(m_pbx.Peer(c))
@@ -456,7 +451,7 @@ Partial Public Class PhoneHandler
     ' The line's call rings at a busy line: it joins that line's call, which becomes a conference.
     Public Function invokeIntrudeDuringCall(ByVal sessionId As String) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim c As PbxCall = Current(line)
         Dim ringing As PbxCall = m_pbx.Peer(c)
         If c Is Nothing OrElse c.State <> CallState.ringingOutgoing OrElse Not Busy(m_pbx.Owner(ringing)) Then Return Status(NoSuchCall, "No call to intrude on")
@@ -469,7 +464,7 @@ Partial Public Class PhoneHandler
 
     Public Function pickupCall(ByVal invoke As PickupCall) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim ringingLine As User = m_pbx.UserByNumber(invoke.number)
         Return Pickup(line, If(ringingLine Is Nothing OrElse ringingLine Is line, Nothing, LastIn(ringingLine, CallState.ringingIncoming)))
     End Function
@@ -477,7 +472,7 @@ Partial Public Class PhoneHandler
     ' All the PBX's lines are one pickup group.
     Public Function groupPickup(ByVal sessionId As String) As AlcStatus
         Dim line As User = LineOf(sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim ringing As PbxCall = Nothing
         For Each u As User In m_pbx.Users
             If u IsNot line AndAlso ringing Is Nothing Then ringing = LastIn(u, CallState.ringingIncoming)
@@ -488,7 +483,7 @@ Partial Public Class PhoneHandler
     ' The digits go to the far side of the current call.
     Public Function sendDTMF(ByVal invoke As SendDTMF) As AlcStatus
         Dim line As User = LineOf(invoke.sessionId)
-        If line Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If line Is Nothing Then Return SessionUnknown()
         Dim c As PbxCall = Current(line)
         If c Is Nothing OrElse (c.State <> CallState.active AndAlso c.State <> CallState.conferenced) Then Return Status(NoSuchCall, "No connected call")
         If m_pbx.Peer(c) IsNot Nothing Then m_pbx.Owner(m_pbx.Peer(c)).Tones &= invoke.number
@@ -501,7 +496,7 @@ Partial Public Class PhoneHandler
         Dim result As New AlcCallState()
         Dim line As User = LineOf(sessionId)
         If line Is Nothing Then
-            result.status = Status(UnknownSession, "Unknown session")
+            result.status = SessionUnknown()
             Return result
         End If
         result.status = Status(0, "OK")
@@ -515,7 +510,7 @@ Partial Public Class PhoneHandler
         Dim result As New CallCapabilitiesResult()
         Dim line As User = LineOf(sessionId)
         If line Is Nothing Then
-            result.status = Status(UnknownSession, "Unknown session")
+            result.status = SessionUnknown()
             Return result
         End If
         result.status = Status(0, "OK")
@@ -533,7 +528,7 @@ Partial Public Class PhoneHandler
         Dim result As New CurrentCallCapabilitiesResult()
         Dim line As User = LineOf(sessionId)
         If line Is Nothing Then
-            result.status = Status(UnknownSession, "Unknown session")
+            result.status = SessionUnknown()
         ElseIf Current(line) Is Nothing Then
             result.status = Status(NoSuchCall, "No current call")
         Else
@@ -549,7 +544,7 @@ Partial Public Class PhoneHandler
         Dim side As PbxCall = Nothing
         If line IsNot Nothing AndAlso IsNumeric(invoke.callRef) Then side = SideOf(line, CLng(invoke.callRef))
         If line Is Nothing Then
-            result.status = Status(UnknownSession, "Unknown session")
+            result.status = SessionUnknown()
         ElseIf side Is Nothing Then
             result.status = Status(NoSuchCall, "No such call")
         Else

@@ -17,8 +17,18 @@ Partial Public Class PhoneHandler
         Return s
     End Function
 
+    Private Shared Function SessionUnknown() As AlcStatus
+        Return Status(UnknownSession, "Unknown session")
+    End Function
+
+    ' The line of a session, or Nothing when the PBX does not know the session.
+    Private Function LineOf(ByVal sessionId As String) As User
+        Dim session As PbxSession = m_pbx.Session(sessionId)
+        Return If(session Is Nothing, Nothing, session.User)
+    End Function
+
     Private Function Known(ByVal sessionId As String) As AlcStatus
-        If m_pbx.Session(sessionId) Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If m_pbx.Session(sessionId) Is Nothing Then Return SessionUnknown()
         Return Status(0, "OK")
     End Function
 
@@ -42,7 +52,7 @@ Partial Public Class PhoneHandler
 
     Public Function subscribe(ByVal invoke As SubscribeInvoke) As AlcStatus
         Dim session As PbxSession = m_pbx.Session(invoke.sessionId)
-        If session Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If session Is Nothing Then Return SessionUnknown()
         If Not m_pbx.Subscribe(session, invoke.subscribeId) Then Return Status(2, "Unknown subscription")
         Dim state As New PhoneStaticStateEvent2()
         state.sessionId = session.Id
@@ -54,7 +64,7 @@ Partial Public Class PhoneHandler
 
     Public Function unsubscribe(ByVal sessionId As String) As AlcStatus
         Dim session As PbxSession = m_pbx.Session(sessionId)
-        If session Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If session Is Nothing Then Return SessionUnknown()
         session.SubscribeId = -1
         Return Status(0, "OK")
     End Function
@@ -99,7 +109,7 @@ Partial Public Class PhoneHandler
     ' Nomadic mode: the line's calls go to a home number; the new state goes out as an event.
     Private Function SetNomad(ByVal sessionId As String, ByVal homeNumber As String) As AlcStatus
         Dim session As PbxSession = m_pbx.Session(sessionId)
-        If session Is Nothing Then Return Status(UnknownSession, "Unknown session")
+        If session Is Nothing Then Return SessionUnknown()
         Dim user As User = session.User
         If homeNumber = "" AndAlso user.NomadNumber = "" Then Return Status(3, "Not in nomadic mode")
         If homeNumber = user.Number Then Return Status(4, "Home number is the line itself")

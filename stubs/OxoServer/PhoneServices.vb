@@ -9,15 +9,6 @@ Imports ValtaZa.PhoneService
 Partial Public Class PhoneHandler
 
     ' The user of a known session, or Nothing.
-    Private Function LineUser(ByVal sessionId As String) As User
-        Dim session As PbxSession = m_pbx.Session(sessionId)
-        Return If(session Is Nothing, Nothing, session.User)
-    End Function
-
-    Private Shared Function SessionUnknown() As AlcStatus
-        Return Status(UnknownSession, "Unknown session")
-    End Function
-
     ' Whether this stand-in serves the operation of that name.
     Private Shared Function Serves(ByVal operation As String) As Boolean
         Return GetType(PhoneHandler).GetMethod(operation) IsNot Nothing
@@ -52,7 +43,7 @@ Partial Public Class PhoneHandler
     ' What the line's set can have programmed through this stand-in. There is no status to carry
     ' an unknown session, so that is a fault.
     Public Function getPhoneSetProgrammingCapabilities(ByVal sessionId As String) As AlcPhoneSetProgrammingCapabilities
-        If LineUser(sessionId) Is Nothing Then Throw New ArgumentException("Unknown session")
+        If LineOf(sessionId) Is Nothing Then Throw New ArgumentException("Unknown session")
         Dim result As New AlcPhoneSetProgrammingCapabilities()
         result.cancelForward = Serves("cancelForward")
         result.clickAndDial = Serves("makeCall")
@@ -67,7 +58,7 @@ Partial Public Class PhoneHandler
 
     Public Function getNomadicState(ByVal sessionId As String) As NomadicStateResult
         Dim result As New NomadicStateResult()
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then
             result.status = SessionUnknown()
             Return result
@@ -81,7 +72,7 @@ Partial Public Class PhoneHandler
     ' The incoming calls of the call log that were not answered and not yet acknowledged.
     Public Function getNbUnansweredCall(ByVal sessionId As String) As NbUCallResult
         Dim result As New NbUCallResult()
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then
             result.status = SessionUnknown()
             Return result
@@ -94,7 +85,7 @@ Partial Public Class PhoneHandler
 
 #Region "Personal attendant"
     Private Function SetPersonalAttendantState(ByVal sessionId As String, ByVal active As Boolean) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         user.PersonalAttendant.personalAttendantState = active
         Return Status(0, "OK")
@@ -109,7 +100,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function setPersonalAttendant(ByVal invoke As SetPersonalAttendant) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         user.PersonalAttendant.internalNumber = invoke.internalNumber
         user.PersonalAttendant.externalNumber = invoke.externalNumber
@@ -119,7 +110,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function getPersonalAttendant(ByVal sessionId As String) As PersonalAttendantResult
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then
             Dim unknown As New PersonalAttendantResult()
             unknown.status = SessionUnknown()
@@ -132,7 +123,7 @@ Partial Public Class PhoneHandler
 
 #Region "Dynamic routing"
     Public Function activateDynamicRouting(ByVal invoke As ActivateDynamicRoutingInvoke) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         user.DynamicRouting.dynamicRoutingState = True
         user.DynamicRouting.number = invoke.number
@@ -142,14 +133,14 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function cancelDynamicRouting(ByVal sessionId As String) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         user.DynamicRouting.dynamicRoutingState = False
         Return Status(0, "OK")
     End Function
 
     Public Function getDynamicRouting(ByVal sessionId As String) As DynamicRoutingResult
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then
             Dim unknown As New DynamicRoutingResult()
             unknown.status = SessionUnknown()
@@ -163,7 +154,7 @@ Partial Public Class PhoneHandler
 #Region "DND and forward by command"
     ' The same static state as setDoNotDisturbState and setForwardState change, with its event.
     Private Function SetDoNotDisturb(ByVal sessionId As String, ByVal active As Boolean) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         user.StaticState.doNotDisturbActivated = active
         StaticStateChanged(user)
@@ -181,7 +172,7 @@ Partial Public Class PhoneHandler
     ' The line's forward: to the voice mail, or to a number (with its user's name when it is a
     ' line of this PBX), or none.
     Private Function SetForward(ByVal sessionId As String, ByVal type As AlcForwardType, ByVal onVM As Boolean, ByVal number As String) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         Dim state As New AlcForwardState()
         state.type = type
@@ -221,7 +212,7 @@ Partial Public Class PhoneHandler
 
     ' The new password is the one login checks from now on.
     Public Function changePassword(ByVal invoke As ChangePassword) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         If invoke.oldPassword <> user.Password Then Return Status(6, "Wrong password")
         user.Password = invoke.newPassword
@@ -235,7 +226,7 @@ Partial Public Class PhoneHandler
 
     Public Function getSDK(ByVal sessionId As String) As SDKResult
         Dim result As New SDKResult()
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then
             result.status = SessionUnknown()
             Return result
@@ -248,7 +239,7 @@ Partial Public Class PhoneHandler
 
     ' The new key gets an item id of its own; its repertory entry is the one repId names.
     Public Function createSDK(ByVal invoke As CreateSDK) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         Dim key As New Key()
         key.itemId = m_pbx.NewItemId()
@@ -261,7 +252,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function modifySDK(ByVal invoke As SetSDK) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         Dim key As Key = user.SpeedDialKeys.Find(Function(k) SameItem(k.itemId, invoke.elt.itemId))
         If key Is Nothing Then Return Status(7, "No such item")
@@ -272,7 +263,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function deleteSDK(ByVal invoke As DeleteSDK) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         If user.SpeedDialKeys.RemoveAll(Function(k) SameItem(k.itemId, invoke.elt.itemId)) = 0 Then Return Status(7, "No such item")
         Return Status(0, "OK")
@@ -283,7 +274,7 @@ Partial Public Class PhoneHandler
     ' all, content holds nbItems of them from index on.
     Public Function getPhoneBook(ByVal invoke As GetPhoneBookInvoke) As PhoneBookResult
         Dim result As New PhoneBookResult()
-        If LineUser(invoke.sessionId) Is Nothing Then
+        If LineOf(invoke.sessionId) Is Nothing Then
             result.status = SessionUnknown()
             Return result
         End If
@@ -304,7 +295,7 @@ Partial Public Class PhoneHandler
     ' Newest first: total counts all entries, content holds nbItems of them from index on.
     Public Function getCallLog(ByVal invoke As GetCallLogInvoke) As CallLogResult
         Dim result As New CallLogResult()
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then
             result.status = SessionUnknown()
             Return result
@@ -316,7 +307,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function notifyCallLog(ByVal invoke As NotifyCallLog) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         invoke.sessionId = Nothing
         user.CallLogNotify = invoke
@@ -324,7 +315,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function modifyCallLog(ByVal invoke As ModifyCallLog) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         For Each change As ItemMod In invoke.content
             Dim entry As CallLogElt = user.CallLog.Find(Function(e) SameItem(e.itemId, change.id))
@@ -335,7 +326,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function deleteCallLog(ByVal invoke As DeleteCallLog) As AlcStatus
-        Dim user As User = LineUser(invoke.sessionId)
+        Dim user As User = LineOf(invoke.sessionId)
         If user Is Nothing Then Return SessionUnknown()
         For Each id As ItemId In invoke.content
             If user.CallLog.RemoveAll(Function(e) SameItem(e.itemId, id)) = 0 Then Return Status(7, "No such item")
@@ -344,7 +335,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Public Function deleteAllCallLog(ByVal sessionId As String) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         user.CallLog.Clear()
         Return Status(0, "OK")
@@ -364,7 +355,7 @@ Partial Public Class PhoneHandler
 
     ' Records the line's active call.
     Public Function startRecord(ByVal sessionId As String) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         If RecordedCall(user) IsNot Nothing Then Return Status(8, "Already recording")
         If CallToRecord(user) Is Nothing Then Return Status(9, "No active call")
@@ -374,7 +365,7 @@ Partial Public Class PhoneHandler
     End Function
 
     Private Function PauseRecording(ByVal sessionId As String, ByVal paused As Boolean) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         If RecordedCall(user) Is Nothing OrElse user.RecordPaused = paused Then Return Status(10, If(paused, "Not recording", "Not paused"))
         user.RecordPaused = paused
@@ -391,7 +382,7 @@ Partial Public Class PhoneHandler
 
     ' Ends the recording; this stand-in keeps no recordings, so stop and cancel end it alike.
     Private Function EndRecording(ByVal sessionId As String) As AlcStatus
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then Return SessionUnknown()
         If RecordedCall(user) Is Nothing Then Return Status(10, "Not recording")
         user.RecordRef = 0
@@ -408,7 +399,7 @@ Partial Public Class PhoneHandler
 
     Public Function getRecordState(ByVal sessionId As String) As RecordStateResult
         Dim result As New RecordStateResult()
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then
             result.status = SessionUnknown()
             Return result
@@ -425,7 +416,7 @@ Partial Public Class PhoneHandler
     ' What the recording state allows now.
     Public Function getCallRecordCapabilities(ByVal sessionId As String) As AlcCallRecordCapabilities
         Dim result As New AlcCallRecordCapabilities()
-        Dim user As User = LineUser(sessionId)
+        Dim user As User = LineOf(sessionId)
         If user Is Nothing Then
             result.status = SessionUnknown()
             Return result
