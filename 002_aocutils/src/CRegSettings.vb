@@ -192,9 +192,8 @@ Public Class CRegSettings
                 Dim hKey As RegistryKey = hSection.OpenSubKey(SubKey(Section), True)
 
                 If Not hKey Is Nothing Then
-                    ' "*" becomes a null name, which the read methods use for the key's unnamed
-                    ' default value.
-                    If Key = "*" Then Key = vbNullString
+                    ' "*" becomes the empty name, the key's unnamed default value.
+                    If Key = "*" Then Key = ""
                     hKey.DeleteValue(Key)
                     hKey.Close()
                 End If
@@ -226,7 +225,7 @@ Public Class CRegSettings
 
 
             Dim hKeyS As Microsoft.Win32.RegistryKey = FKey.OpenSubKey(SubKey(Section), True)
-            If Key = "*" Then Key = vbNullString
+            If Key = "*" Then Key = ""
             hKeyS.DeleteValue(Key)
             hKeyS.Close()
         Else
@@ -399,7 +398,7 @@ Public Class CRegSettings
         ' CreateSubKey opens the path and creates any missing part of it. There is no Try here, so
         ' errors go to the caller.
         theKey = FKey.CreateSubKey(SubKey(Section))
-        If Key = "*" Then Key = vbNullString
+        If Key = "*" Then Key = ""
         ' An empty Setting deletes the value rather than storing an empty string, and the False
         ' argument keeps a missing value from raising an error.
         If Len(Setting) = 0 Then

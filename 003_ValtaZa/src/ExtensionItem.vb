@@ -1050,8 +1050,9 @@ Public Class ExtensionItem
     End Sub
     ''' <summary>
     ''' The stop flag is set first so that OnMonitoringStop also logs out. TimeoutMs stays at 2000
-    ''' for later calls on this session. mvarStateMonitoring is not reset here; OnMonitoringStop
-    ''' returns it to Idle. Always returns True.
+    ''' for later calls on this session. Once the stop is sent, OnMonitoringStop runs here and
+    ''' returns the line to Idle, so the end of the event stream, if it comes later, finds nothing
+    ''' to do. Always returns True.
     ''' </summary>
     <DispId(18)> Public Function MonitorStop() As Boolean
         Dim EventSubResult As Boolean
@@ -1059,13 +1060,7 @@ Public Class ExtensionItem
         m_Session.TimeoutMs = 2000
         EventSubResult = m_Session.PhoneEventUnSubscription()
 
-        If mvarStateMonitoring = MonitoringState.Monitoring Then
-            mvarMonitorReport = 0
-            m_Session.Logout()
-
-            Log_const.MyGLog.Add(Assembly.valtaza, Severity.Information, Category.Comments, "Raise Event MonitoringStop Address: " + Address.ToString)
-            RaiseEvent MonitoringStop(Address)
-        End If
+        OnMonitoringStop()
 
         EventSubResult = True
         Return EventSubResult
@@ -1694,6 +1689,8 @@ Public Class ExtensionItem
 
                             Case AlcForwardType.IMMEDIATE
                                 NewUncondForwardNumber = TmpPhoneStaticState.forwardState.targetNumber
+
+                                RaiseEvent PropertyChange(aocExtensionProperties.PropUncondForward, NewUncondForwardNumber)
 
                             Case AlcForwardType.ON_BUSY
                                 NewCallForwardOnBusyNumber = TmpPhoneStaticState.forwardState.targetNumber

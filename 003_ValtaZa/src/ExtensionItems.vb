@@ -120,6 +120,7 @@ Public Class ExtensionItems
                     Ext_It.EntryID = mCol.Count.ToString
 
                 Else
+                    Ext_It.Terminate()
                     Ext_It = Nothing
                 End If
             End If
@@ -289,7 +290,7 @@ Public Class ExtensionItems
     Public Sub Remove(ByRef ext_it As ValtaZa.ExtensionItem)
         'only if the Ext_It is set with allright values
         If Not ext_it Is Nothing Then
-            mCol.Remove(ext_it.EntryID)
+            mCol.Remove(ext_it.UserLogin)
             ext_it = Nothing
         End If
     End Sub

@@ -451,8 +451,9 @@ Imports ValtaZa.Configuration
         ' True indicates that the UnSubribe was requested by the application (non spontaneous)
         m_EvtStopRequested = True
 
-        ' LinkDownWaitProc reads the field, not the argument. Setting it True here means a link
-        ' down seen after this call does not schedule a new subscription.
+        ' LinkDownWaitProc reads the field, not the argument. Setting it True here means the end
+        ' of the channel that this call brings is no link down, and one seen before it does not
+        ' schedule a new subscription.
         EventStopSubscribe(m_EvtStopRequested)
     End Sub
 
@@ -937,9 +938,11 @@ Imports ValtaZa.Configuration
     Public Function PhoneEventUnSubscription() As Boolean
         Dim bRetVal As Boolean = False
         ' EventStopSubscribe clears m_PhoneEventSubscriptionDone in its Finally. After it, the
-        ' PhoneUnSubscription call below sends nothing and the result is True.
+        ' PhoneUnSubscription call below sends nothing and the result is True. The stop of a running
+        ' channel is reported here, as the end of that channel is no link down.
         If m_EventSubscribeID <> -1 Then
             EventStopSubscribe()
+            OnMonitoringStop()
         End If
         PhoneUnSubscription()
         If m_PhoneEventSubscriptionDone = False Then
@@ -952,9 +955,11 @@ Imports ValtaZa.Configuration
 #Region "LinkDown"
     ''' <summary>
     ''' Also called from PhoneSubscription when a subscribe request fails with a WebException, so a
-    ''' network failure there goes through the same stop-and-retry path.
+    ''' network failure there goes through the same stop-and-retry path. The end of a channel that
+    ''' the application is stopping is no link down: PhoneEventUnSubscription reports that stop.
     ''' </summary>
     Sub OnSoapEventLinkDown() Handles m_soapEvent.OnSoapEventLinkDown
+        If m_EvtStopRequested Then Exit Sub
 
         m_LinkDownTask = New TaskInfo()
         m_LinkDownTask.service = Me

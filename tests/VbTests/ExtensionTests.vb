@@ -16,6 +16,13 @@ Public Class ExtensionTests
         Dim wrong As ExtensionItem = Nothing
         session.ExtensionItems.Add("carol", "bad", wrong)
         Assert.Null(wrong)
+        Dim carol As ExtensionItem = Nothing
+        session.ExtensionItems.Add("carol", "3333", carol)
+        session.ExtensionItems.Remove(bob)
+        Assert.Equal(2, session.ExtensionItems.Count)
+        Assert.Same(carol, session.ExtensionItems(2))
+        Assert.Same(carol, session.ExtensionItems("carol"))
+        Assert.Same(alice, session.ExtensionItems(1))
         session.ExtensionItems.Remove("alice")
         Assert.Equal(1, session.ExtensionItems.Count)
         session.Disconnect("test")

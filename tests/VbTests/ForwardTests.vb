@@ -17,6 +17,12 @@ Public Class ForwardTests
         ext.UncondForward = "101"
         Assert.True(TestPbx.WaitFor(Function() events.Contains("PropUncondForward=101")))
         Assert.Equal("101", ext.UncondForward)
+        ' Another session of the line, logged in but not monitored, asks for it.
+        Dim other As ExtensionItem = TestPbx.Line("alice", "1111")
+        Dim asked As New List(Of String)
+        AddHandler other.PropertyChange, Sub(ByRef p As ExtensionItem.aocExtensionProperties, ByRef v As Object) asked.Add(p.ToString() & "=" & v.ToString())
+        other.GetForwardStateByEvent()
+        Assert.Equal({"PropUncondForward=101"}, asked.ToArray())
         ext.DND = True
         Assert.True(TestPbx.WaitFor(Function() ext.DND))
         Assert.Contains("PropDND=0", events.ToArray())

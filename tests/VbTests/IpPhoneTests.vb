@@ -134,8 +134,13 @@ Public Class IpPhoneTests
         Ini("[ENGLISH_STRINGS]", "ERRTYPE_146=2", "ERR_146=Connection failed", "ERRLABEL_146=No answer from the IP board")
         audibitlib.HandSet.Present = True
         Dim ext As ExtensionItem = Nothing
-        Dim log As String = LogTests.Captured(Sub() Assert.Equal(0, TestPbx.NewSession().ExtensionItems.Add(IpLogin, "4444", ext)))
+        ' A refused password keeps no line, and leaves the stack free for the right one.
+        Dim session As Session = TestPbx.NewSession()
+        session.ExtensionItems.Add(IpLogin, "bad", ext)
+        Assert.Null(ext)
+        Dim log As String = LogTests.Captured(Sub() Assert.Equal(0, session.ExtensionItems.Add(IpLogin, "4444", ext)))
         m_started.Add(ext.IPAPI)
+        Assert.Single(Text.RegularExpressions.Regex.Matches(log, "IP API InitTSCIP is Success"))
         Assert.True(ext.IPAPI.IsEdnIP)
         Assert.Contains("IP API SetStack with ABERS start", log)
         Assert.Contains("InitTSCIP begin, Codec is 3 , IP Address is 127.0.0.1", log)
@@ -240,6 +245,19 @@ Public Class IpPhoneTests
         Hand(0, 0, 153, 145)
         Assert.True(TestPbx.WaitFor(Function() errors.Count > 0))
         Assert.Equal({"153#145#4#N/A#N/A"}, errors.ToArray())
+
+        ' Stopped and monitored again ten times: each stop logs out and closes the stack, each
+        ' Monitor starts it again.
+        For i As Integer = 1 To 10
+            Dim sessionId As String = ext.session.SessionID
+            ext.MonitorStop()
+            Assert.Equal(i, MonitoringTests.Count(events, "MonitoringStop"))
+            Assert.Null(TestPbx.Server.Pbx.Session(sessionId))
+            Assert.Null(ext.IPAPI.MyHandset)
+            Assert.True(ext.Monitor(ExtensionItem.aocMonitorModes.DiallerInSysTray))
+            Assert.True(TestPbx.WaitFor(Function() MonitoringTests.Count(events, "Monitoring") = i + 1))
+            Assert.NotNull(ext.IPAPI.MyHandset)
+        Next
         ext.MonitorStop()
     End Sub
 

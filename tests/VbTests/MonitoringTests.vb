@@ -20,7 +20,7 @@ Public Class MonitoringTests
         Return events
     End Function
 
-    Private Shared Function Count(ByVal events As List(Of String), ByVal text As String) As Integer
+    Friend Shared Function Count(ByVal events As List(Of String), ByVal text As String) As Integer
         SyncLock events
             Return events.FindAll(Function(e) e = text).Count
         End SyncLock
