@@ -288,12 +288,21 @@ Public Class CallItem
             End If
             If (change.changeFlag And OxoCallChangeFlag.callChange_state) <> 0 Then
                 m_Cause = change.cause
-                ' Held for a consultation: the coming consultation call gets its own item
+                ' Held for a consultation: the consultation call is the line's call being set up,
+                ' the item MakeCall added (not yet or just bound); one that no item of the line
+                ' stands for gets its own item
                 If change.state = PhoneService.CallState.held AndAlso change.cause = PhoneService.CallCause.consultation AndAlso m_ConsultCall Is Nothing Then
-                    m_ConsultCall = New CallItem
-                    m_ConsultCall.Session = m_Session
-                    m_ConsultCall.ExtensionEntryID = m_ExtensionEntryID
-                    m_ConsultCall.Attachment.Parent = Me
+                    If TypeOf Attachment.Parent Is CallItems Then
+                        For Each made As CallItem In DirectCast(Attachment.Parent, CallItems)
+                            If made IsNot Me AndAlso (made.State = aocCallStates.CallStateNone OrElse made.State = aocCallStates.CallStateInit) Then m_ConsultCall = made
+                        Next
+                    End If
+                    If m_ConsultCall Is Nothing Then
+                        m_ConsultCall = New CallItem
+                        m_ConsultCall.Session = m_Session
+                        m_ConsultCall.ExtensionEntryID = m_ExtensionEntryID
+                        m_ConsultCall.Attachment.Parent = Me
+                    End If
                 End If
                 SetState(change.state)
             End If
