@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports System.Threading.Tasks
 Imports ValtaZa
@@ -312,6 +313,13 @@ Public Class SupervisionTests
             alice.MonitorStop()
             Assert.True(TestPbx.WaitFor(Function() local.ConnectionStatus = ConnectionStatus.OutOfService))
             supervision.Disconnect()
+            ' Monitoring the line again brings the disconnected site nothing.
+            Dim events As List(Of String) = Recorded(local)
+            MonitoringTests.Monitored(alice)
+            bob.DND = False
+            Threading.Thread.Sleep(1000)
+            Assert.Empty(events)
+            Assert.Equal(ConnectionStatus.OutOfService, local.ConnectionStatus)
         Finally
             alice.MonitorStop()
             Reset(TestPbx.Server.Pbx, "101")
@@ -319,9 +327,10 @@ Public Class SupervisionTests
     End Sub
 
     ' A node that joins the central services' network becomes a site of PbxList (Added), which
-    ' Connect(guid) connects; a node that leaves is taken out (Deleted).
+    ' Connect(guid) connects; a node that leaves is disconnected and taken out (Deleted).
     <Fact>
     Public Sub NodesJoiningAndLeavingTheNetworkChangePbxList()
+        Remote.Pbx.SupervisionEvents = False
         Dim data As String = CentralServicesData("nodes", AddressOf WithoutRemoteNode)
         Dim alice As ExtensionItem = Nothing
         Dim supervision As SupervisionManager = SupervisingSession(data, alice).Supervision
@@ -340,13 +349,24 @@ Public Class SupervisionTests
             Assert.Equal(ConnectionStatus.OutOfService, remoteSite.ConnectionStatus)
             Assert.True(supervision.Connect(RemoteGuid))
             Assert.True(TestPbx.WaitFor(Function() remoteSite.ConnectionStatus = ConnectionStatus.InService))
+            ' Its pooling listener's worker, a foreground thread, keeps a client process alive.
+            Dim listener As Object = GetType(Site).GetProperty("m_Listener", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(remoteSite)
+            Dim worker As Threading.Thread = CType(GetType(PoolingListener).GetField("m_WorkerThread", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(listener), Threading.Thread)
+            Assert.False(worker.IsBackground)
+            Dim events As List(Of String) = Recorded(remoteSite)
             Rewrite(data, WithoutRemoteNode(IO.File.ReadAllText(TestPbx.CentralServicesData)))
             Assert.True(TestPbx.WaitFor(Function() supervision.PbxList.Count = 1))
             Assert.Equal({"added " & LocalGuid, "added " & RemoteGuid, "deleted " & RemoteGuid}, changes)
             Assert.False(supervision.Connect(RemoteGuid))
+            Assert.True(TestPbx.WaitFor(Function() remoteSite.ConnectionStatus = ConnectionStatus.OutOfService AndAlso Not worker.IsAlive))
+            SetCall(Remote.Pbx, "200", "201", False)
+            Threading.Thread.Sleep(1500)
+            Assert.Empty(events)
         Finally
             If remoteSite IsNot Nothing Then remoteSite.Disconnect()
             supervision.Disconnect()
+            Reset(Remote.Pbx, "200", "201")
+            Remote.Pbx.SupervisionEvents = True
         End Try
     End Sub
 

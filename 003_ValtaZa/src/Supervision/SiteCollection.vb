@@ -294,12 +294,13 @@ Namespace Supervision
         End Sub
 
         ''' <summary>
-        ''' Every site whose GUID matches is removed, each raising Deleted.
+        ''' Every site whose GUID matches is disconnected and removed, each raising Deleted.
         ''' </summary>
         Private Sub m_AocCS_nodeDeletedEventHandler(ByVal sender As Object, ByVal oxoNode As aocCS.NodeEventArgs) Handles m_AocCS.nodeDeletedEventHandler
             For Each site As Site In Me
                 If Not (site Is Nothing) Then
                     If (site.GUID.Equals(oxoNode.m_nodeGuid)) Then
+                        site.Disconnect()
                         RemoveSite(site)
                     End If
                 End If

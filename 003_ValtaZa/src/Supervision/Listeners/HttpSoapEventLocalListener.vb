@@ -59,6 +59,7 @@ Namespace Supervision.Listeners
                 ' and unmanaged resources.
                 If disposing Then
                     ' Dispose managed resources.
+                    service = Nothing
                 End If
 
                 ' Call the appropriate methods to clean up
