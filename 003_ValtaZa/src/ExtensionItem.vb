@@ -1050,9 +1050,9 @@ Public Class ExtensionItem
     End Sub
     ''' <summary>
     ''' The stop flag is set first so that OnMonitoringStop also logs out. TimeoutMs stays at 2000
-    ''' for later calls on this session. Once the stop is sent, OnMonitoringStop runs here and
-    ''' returns the line to Idle, so the end of the event stream, if it comes later, finds nothing
-    ''' to do. Always returns True.
+    ''' for later calls on this session. Once the stop is sent, OnMonitoringStop runs here as well
+    ''' (the stop of a running channel has run it already), so the line is Idle when this returns.
+    ''' Always returns True.
     ''' </summary>
     <DispId(18)> Public Function MonitorStop() As Boolean
         Dim EventSubResult As Boolean
