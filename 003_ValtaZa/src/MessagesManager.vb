@@ -124,9 +124,10 @@ Public Class MessagesManager
             ' even when this login fails.
             m_VMPassword = VMPassword
             m_VMNumber = VMNumber
-            ' This result is the only thing that decides whether a reconnect triggers a
-            ' relogin.
+            ' This result, until a Logout, decides whether a reconnect triggers a relogin;
+            ' it is also what the caller gets back.
             m_connectionStatus = m_Session.MessagingLogin(VMPassword, VMNumber)
+            Login = m_connectionStatus
         Catch ex As Exception
             MyGLog.Add(Assembly.General, Severity.Exeption, Category.Internal, "Login exception occur: " & ex.ToString)
         End Try
@@ -150,6 +151,8 @@ Public Class MessagesManager
     <System.Runtime.InteropServices.DispId(4)> _
     Public Function Logout()
         Try
+            ' A mailbox logged out stays out: no later PhoneEventSubscribed logs it in again.
+            m_connectionStatus = False
             ' The server logout comes before the local clear. If it throws, the items are kept
             ' and nothing is cleared.
             m_Session.MessagingLogout()
@@ -164,8 +167,8 @@ Public Class MessagesManager
 
     ''' <summary>
     ''' On a PhoneEventSubscribed event this logs out and logs in again with the stored
-    ''' credentials, but only if the last login call returned True. If that relogin throws,
-    ''' m_connectionStatus keeps its old value, so the next event tries again.
+    ''' credentials, but only if the last login call returned True and no Logout came after it.
+    ''' If that relogin throws, m_connectionStatus stays False as Logout left it.
     ''' </summary>
     Private Sub m_Session_PhoneEventSubscribed() Handles m_Session.PhoneEventSubscribed
         If m_connectionStatus = True Then

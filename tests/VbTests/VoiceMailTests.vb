@@ -279,7 +279,7 @@ Public Class VoiceMailTests
         Dim bob As ExtensionItem = TestPbx.Line("bob", "2222")
         Dim mm As MessagesManager = bob.MessagesManager
         Dim states As List(Of State) = VoiceMailTests.States(mm)
-        mm.Login("2525", "101")
+        Assert.True(mm.Login("2525", "101"))
         Dim first As String = mm.Session.VMSessionID
         Assert.Equal(-1L, TestPbx.Server.Pbx.Session(first).SubscribeId)
         MonitoringTests.Monitored(bob)
@@ -292,7 +292,7 @@ Public Class VoiceMailTests
         ' password has become right.
         Dim carol As ExtensionItem = TestPbx.Line("carol", "3333")
         Dim failed As MessagesManager = carol.MessagesManager
-        failed.Login("0000", "102")
+        Assert.False(failed.Login("0000", "102"))
         Assert.Equal("", failed.Session.VMSessionID)
         Dim rec As RecordItem = Nothing
         Assert.Equal(State.Unlogged, failed.Record(rec))
@@ -308,6 +308,15 @@ Public Class VoiceMailTests
             user.VoiceMailPassword = "3535"
         End Try
         carol.MonitorStop()
+
+        ' Nor is a mailbox that was logged out.
+        mm.Logout()
+        bob.MonitorStop()
+        subscribed = False
+        AddHandler mm.Session.PhoneEventSubscribed, Sub() subscribed = True
+        bob.Monitor(ExtensionItem.aocMonitorModes.DiallerInSysTray)
+        Assert.True(TestPbx.WaitFor(Function() subscribed))
+        Assert.Equal("", mm.Session.VMSessionID)
         bob.MonitorStop()
     End Sub
 
