@@ -2332,8 +2332,9 @@ Imports ValtaZa.Configuration
                     End If
 
                     ' MessagingSubscription checks m_EventSubscribeID itself and sends nothing
-                    ' while no application subscription has an ID yet.
-                    If Not m_MessagingEventSubscriptionDone Then
+                    ' while no application subscription has an ID yet. It is called only for a
+                    ' LOGGED answer, since without a session it would log in again.
+                    If answer.state = MessagingService.IMState.LOGGED AndAlso Not m_MessagingEventSubscriptionDone Then
                         MessagingSubscription(VMSessionID)
                     End If
 
@@ -2406,8 +2407,8 @@ Imports ValtaZa.Configuration
                             m_MessagingEventSubscriptionDone = True
                         ' Code 55 drops the VM session. The recursive call then logs in again
                         ' through MessagingLogin with the stored number and password.
-                        ' MessagingLogin may itself call back here, because
-                        ' m_MessagingEventSubscriptionDone is still False.
+                        ' MessagingLogin may itself call back here when that login answers
+                        ' LOGGED, because m_MessagingEventSubscriptionDone is still False.
                         Case 55
                             ' To Avoid this Session to be re-use
                             m_VMSessionID = ""

@@ -94,10 +94,12 @@ Partial Public Class MessagingHandler
                                                                       End Function)
     End Sub
 
-    ' The mailbox is the user's, named by line number or login.
+    ' The mailbox is the user's, named by line number or login. A wrong password is answered
+    ' with the UNLOGGED state and no session.
     Public Function login(ByVal pVoiceMailPassword As String, ByVal pPhoneNumber As String) As AlcSessionResult
         Dim user As User = m_pbx.Users.Find(Function(u) u.Number = pPhoneNumber OrElse u.Login = pPhoneNumber)
-        If user Is Nothing OrElse user.VoiceMailPassword <> pVoiceMailPassword Then Throw New ArgumentException("Bad mailbox or password")
+        If user Is Nothing Then Throw New ArgumentException("Bad mailbox")
+        If user.VoiceMailPassword <> pVoiceMailPassword Then Return New AlcSessionResult()
         Dim ms As New MailSession()
         ms.Session = m_pbx.OpenSession(user, "mail")
         m_mail(ms.Session.Id) = ms
