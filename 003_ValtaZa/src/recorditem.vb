@@ -121,9 +121,7 @@ Public Class RecordItem
             If MsgHeader IsNot Nothing Then
                 PlayresultItems = m_Session.play("")
                 State = CType(PlayresultItems.state, MessagesManager.aocMessageItemState)
-                If Position <> Nothing Then
-                    Position = PlayresultItems.position
-                End If
+                Position = PlayresultItems.position
             End If
 
         Catch ex As Exception
@@ -150,9 +148,7 @@ Public Class RecordItem
         Try
             PauseResult = m_Session.pause
             State = CType(PauseResult.state, MessagesManager.aocMessageItemState)
-            If Position <> Nothing Then
-                Position = PauseResult.position
-            End If
+            Position = PauseResult.position
         Catch ex As Exception
             MyGLog.Add(Assembly.Dial, Severity.Error, Category.telephony, "Pause exception occur: " & ex.ToString)
         End Try

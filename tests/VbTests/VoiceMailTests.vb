@@ -215,13 +215,16 @@ Public Class VoiceMailTests
         Dim mm As MessagesManager = carol.MessagesManager
         Dim rec As RecordItem = Nothing
         Assert.Equal(State.Record, mm.Record(rec))
+        Threading.Thread.Sleep(1000)
         Assert.Equal(State.RecordPaused, rec.Pause())
         Assert.Equal(State.Record, rec.Pause())
         Assert.Equal(State.RecordIdle, rec.Stop())
         Dim position As Integer = 1
         Assert.Equal(State.PlayRecord, rec.Play(position))
         Assert.Equal(0, position)
-        Assert.Equal(State.PlayRecordPaused, rec.Pause())
+        mm.Session.fastforward()
+        Assert.Equal(State.PlayRecordPaused, rec.Pause(position))
+        Assert.NotEqual(0, position)
         Assert.Equal(State.RecordIdle, rec.Stop())
         Assert.Equal(State.Record, rec.Append())
         Assert.Equal(New String() {TestPbx.Server.Pbx.Address & "/voicemail/carol/draft-" & mm.Session.VMSessionID & ".wav"}, rec.DraftUrls)
