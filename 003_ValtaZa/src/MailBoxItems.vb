@@ -362,9 +362,8 @@ Public Class MailBoxItems
     ''' <param name="MsgId">Message identifier to be deleted</param>
     <System.Runtime.InteropServices.DispId(7)> _
     Public Function DeleteMessage(ByVal MsgId As String)
-        ' Two slots, of which only slot 0 is filled, so slot 1 is sent as Nothing. The local
-        ' collection is not changed here.
-        Dim MsgIdAsArray(0 To 1) As String
+        ' One slot, holding the id. The local collection is not changed here.
+        Dim MsgIdAsArray(0 To 0) As String
 
         Try
             If MsgId IsNot Nothing Then
@@ -405,9 +404,9 @@ Public Class MailBoxItems
     Public Function DeleteAllMessages()
 
         Try
-            ' Length is Count + 1, filled from Count - 1 down to 0. For example, with 3 items,
-            ' slots 2, 1 and 0 get ids in reverse enumeration order and slot 3 stays Nothing.
-            Dim MsgIdList(0 To Count) As String
+            ' Length is Count, filled from Count - 1 down to 0. For example, with 3 items,
+            ' slots 2, 1 and 0 get ids in reverse enumeration order.
+            Dim MsgIdList(0 To Count - 1) As String
             Dim Index As Integer = Count - 1
             Dim mbItem As MailBoxItem
             For Each mbItem In Me
