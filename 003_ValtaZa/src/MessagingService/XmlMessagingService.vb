@@ -534,7 +534,7 @@ Namespace MessagingService
         ''' The body element comes from the method name, "e_MailBoxState", and the reply is read
         ''' from an element of the same name.
         ''' </summary>
-        <System.Web.Services.Protocols.SoapRpcMethodAttribute("e_MailNotif", RequestNamespace:="http://xmlapi.lormevan.com/messaging", ResponseNamespace:="http://xmlapi.lormevan.com/messaging")>
+        <System.Web.Services.Protocols.SoapRpcMethodAttribute("e_MailBoxState", RequestNamespace:="http://xmlapi.lormevan.com/messaging", ResponseNamespace:="http://xmlapi.lormevan.com/messaging")>
         Public Function e_MailBoxState() As <System.Xml.Serialization.SoapElementAttribute("e_MailBoxState")> MailBoxStateEvent
             ' Empty argument array, the same as for e_MailNotif.
             Dim results() As Object = Me.Invoke("e_MailBoxState", New Object(-1) {})
