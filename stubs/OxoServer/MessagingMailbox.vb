@@ -94,10 +94,12 @@ Partial Public Class MessagingHandler
                                                                       End Function)
     End Sub
 
-    ' The mailbox is the user's, named by line number or login.
+    ' The mailbox is the user's, named by line number or login. A wrong password is answered
+    ' with the UNLOGGED state and no session.
     Public Function login(ByVal pVoiceMailPassword As String, ByVal pPhoneNumber As String) As AlcSessionResult
         Dim user As User = m_pbx.Users.Find(Function(u) u.Number = pPhoneNumber OrElse u.Login = pPhoneNumber)
-        If user Is Nothing OrElse user.VoiceMailPassword <> pVoiceMailPassword Then Throw New ArgumentException("Bad mailbox or password")
+        If user Is Nothing Then Throw New ArgumentException("Bad mailbox")
+        If user.VoiceMailPassword <> pVoiceMailPassword Then Return New AlcSessionResult()
         Dim ms As New MailSession()
         ms.Session = m_pbx.OpenSession(user, "mail")
         m_mail(ms.Session.Id) = ms
@@ -173,8 +175,10 @@ Partial Public Class MessagingHandler
         Return list.GetRange(pIndex, Math.Min(pNbItems, list.Count - pIndex)).ToArray()
     End Function
 
+    ' A list with a missing id is refused.
     Public Sub deleteMessages(ByVal pSvcSessionId As String, ByVal pMessageIdList() As String)
         Dim user As User = Mail(pSvcSessionId).Session.User
+        If Array.IndexOf(pMessageIdList, Nothing) >= 0 Then Throw New ArgumentException("Missing message id")
         If user.Messages.RemoveAll(Function(m) Array.IndexOf(pMessageIdList, m.msgId) >= 0) > 0 Then MailChanged(user)
     End Sub
 

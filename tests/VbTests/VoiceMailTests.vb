@@ -215,13 +215,16 @@ Public Class VoiceMailTests
         Dim mm As MessagesManager = carol.MessagesManager
         Dim rec As RecordItem = Nothing
         Assert.Equal(State.Record, mm.Record(rec))
+        Threading.Thread.Sleep(1000)
         Assert.Equal(State.RecordPaused, rec.Pause())
         Assert.Equal(State.Record, rec.Pause())
         Assert.Equal(State.RecordIdle, rec.Stop())
         Dim position As Integer = 1
         Assert.Equal(State.PlayRecord, rec.Play(position))
         Assert.Equal(0, position)
-        Assert.Equal(State.PlayRecordPaused, rec.Pause())
+        mm.Session.fastforward()
+        Assert.Equal(State.PlayRecordPaused, rec.Pause(position))
+        Assert.NotEqual(0, position)
         Assert.Equal(State.RecordIdle, rec.Stop())
         Assert.Equal(State.Record, rec.Append())
         Assert.Equal(New String() {TestPbx.Server.Pbx.Address & "/voicemail/carol/draft-" & mm.Session.VMSessionID & ".wav"}, rec.DraftUrls)
@@ -279,7 +282,7 @@ Public Class VoiceMailTests
         Dim bob As ExtensionItem = TestPbx.Line("bob", "2222")
         Dim mm As MessagesManager = bob.MessagesManager
         Dim states As List(Of State) = VoiceMailTests.States(mm)
-        mm.Login("2525", "101")
+        Assert.True(mm.Login("2525", "101"))
         Dim first As String = mm.Session.VMSessionID
         Assert.Equal(-1L, TestPbx.Server.Pbx.Session(first).SubscribeId)
         MonitoringTests.Monitored(bob)
@@ -292,7 +295,7 @@ Public Class VoiceMailTests
         ' password has become right.
         Dim carol As ExtensionItem = TestPbx.Line("carol", "3333")
         Dim failed As MessagesManager = carol.MessagesManager
-        failed.Login("0000", "102")
+        Assert.False(failed.Login("0000", "102"))
         Assert.Equal("", failed.Session.VMSessionID)
         Dim rec As RecordItem = Nothing
         Assert.Equal(State.Unlogged, failed.Record(rec))
@@ -308,6 +311,15 @@ Public Class VoiceMailTests
             user.VoiceMailPassword = "3535"
         End Try
         carol.MonitorStop()
+
+        ' Nor is a mailbox that was logged out.
+        mm.Logout()
+        bob.MonitorStop()
+        subscribed = False
+        AddHandler mm.Session.PhoneEventSubscribed, Sub() subscribed = True
+        bob.Monitor(ExtensionItem.aocMonitorModes.DiallerInSysTray)
+        Assert.True(TestPbx.WaitFor(Function() subscribed))
+        Assert.Equal("", mm.Session.VMSessionID)
         bob.MonitorStop()
     End Sub
 
