@@ -250,8 +250,8 @@ Imports acttllib
         ' Translation options for the call destination
         Private ReadOnly Property TranslateOption()
             Get
-                ' The registry is read at most once per instance, since nothing in this class
-                ' clears m_ForceLDLoad. Only the FORCELD bit is changed; the other bits of
+                ' The registry is read once per instance, and again after Empty clears
+                ' m_ForceLDLoad. Only the FORCELD bit is changed; the other bits of
                 ' m_TranslateOption are kept.
                 If m_ForceLDLoad = False Then
 
@@ -300,8 +300,10 @@ Imports acttllib
             mvarInputNumber = ""
             mvarInputOrigin = 0
 
-            ' Translation options go back to CARDOVERRIDE alone; m_Origin is kept.
+            ' Translation options go back to CARDOVERRIDE alone, and FORCELD is read again from the
+            ' registry on the next translation; m_Origin is kept.
             m_TranslateOption = LINETRANSLATEOPTION.CARDOVERRIDE
+            m_ForceLDLoad = False
             m_MinExternalAddressSize = -1
 
         End Function
@@ -490,7 +492,7 @@ Imports acttllib
                 If mvarCanonicalNumber.Chars(0) = "+"c Then
                     Dim ncc As Integer
                     ncc = ExtractCountryCode(mvarCanonicalNumber.Remove(0, 1)) ' Remove the +
-                    If mvarCanonicalNumber.Chars(ncc.ToString.Length + 1) <> " "c Then 'Insert a space unless there is already one
+                    If mvarCanonicalNumber.Length > ncc.ToString.Length + 1 AndAlso mvarCanonicalNumber.Chars(ncc.ToString.Length + 1) <> " "c Then 'Insert a space unless there is already one or nothing follows
                         mvarCanonicalNumber = mvarCanonicalNumber.Insert(ncc.ToString.Length + 1, " ")
                     End If
                 End If
@@ -681,12 +683,15 @@ Imports acttllib
                     If m_Origin And lanralinAddressCallOrigin.OriginOutbound Then
                         ' With size 4, strTmp holds exactly four characters, so Substring(0, 2) is
                         ' in range. An outbound "36xx" number is marked External, but the method
-                        ' still returns False, so TranslateAddress routes it untranslated.
+                        ' still returns False, so TranslateAddress routes it untranslated. The
+                        ' outside access is put before it here for a number the user dialled only:
+                        ' TranslateAddress puts it before the others.
                         If (strTmp.Substring(0, 2) = "36") Then
                             mvarCanonicalNumber = strTmp
 
                             If _
                                 MinExternalAddressSize = 0 And _
+                                Not ((m_Origin And (lanralinAddressCallOrigin.OriginUser Or lanralinAddressCallOrigin.OriginMakeCall)) = 0) And _
                                 Not (TapiSingleton.TelephonyOutsideAccess.Length = 0) Then
                                 mvarCanonicalNumber = TapiSingleton.TelephonyOutsideAccess & mvarCanonicalNumber
                             End If

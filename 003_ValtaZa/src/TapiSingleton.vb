@@ -146,7 +146,7 @@ Friend Class TapiSingleton
                             For Each oItem In m_oLocations
                                 m_oLocation = oItem
                                 If m_oLocation.PermanentLocationID = s_CurrentID Then
-                                    mvarOutsideAccess = m_oLocation.LongDistanceAccessCode.ToString
+                                    mvarOutsideAccess = m_oLocation.LocalAccessCode.ToString
                                     m_TelephonyOutsideAccess = mvarOutsideAccess
                                     Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Informational, LANRALIN_TAPI_ADDRESS_SPECIFIC_LOGGING, "findTelephonySettings() OutsideAccess: " & mvarOutsideAccess)
                                     mvarCountryCode = m_oLocation.CountryCode.ToString
@@ -166,9 +166,10 @@ Friend Class TapiSingleton
                     reLookLikeANumber = New System.Text.RegularExpressions.Regex("([^0-9])", _
                         Text.RegularExpressions.RegexOptions.Compiled)
                     If Not bUseExtensionItem Then
-                        ' After Exit For, m_oLocation is the matched location. Without a match, it
-                        ' is the last location visited.
-                        ncountrycode = m_oLocation.CountryID
+                        ' After Exit For, m_oLocation is the matched location. Without a match,
+                        ' mvarOutsideAccess is still Nothing and no country is taken, so the rule
+                        ' read below is the default.
+                        If Not mvarOutsideAccess Is Nothing Then ncountrycode = m_oLocation.CountryID
                     Else
                         ' Only a COMException is caught below, so a country code that CInt cannot
                         ' convert propagates to the caller.

@@ -122,6 +122,12 @@ Friend Class Location
         End Get
     End Property
 
+    Public ReadOnly Property LocalAccessCode() As String Implements ITLocationInfo.LocalAccessCode
+        Get
+            Return m_outsideAccess
+        End Get
+    End Property
+
     Public ReadOnly Property LongDistanceAccessCode() As String Implements ITLocationInfo.LongDistanceAccessCode
         Get
             Return m_longDistanceAccess

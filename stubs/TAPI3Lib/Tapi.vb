@@ -43,6 +43,7 @@ End Interface
 
 Public Interface ITLocationInfo
     ReadOnly Property PermanentLocationID() As Integer
+    ReadOnly Property LocalAccessCode() As String
     ReadOnly Property LongDistanceAccessCode() As String
     ReadOnly Property CountryCode() As Integer
     ReadOnly Property CityCode() As String

@@ -31,6 +31,15 @@ Public Class Dialing
         Return String.Format("{0}: {1} / {2}", result, a.CanonicalNumber, a.DialableNumber)
     End Function
 
+    ' Two numbers on one Address, emptied between them: "canonical / dialable" of the second
+    Public Function AfterEmpty(ByVal origin As Integer, ByVal first As String, ByVal second As String) As String
+        Dim a As New Address
+        a.Number(origin) = first
+        a.Empty()
+        a.Number(origin) = second
+        Return String.Format("{0} / {1}", a.CanonicalNumber, a.DialableNumber)
+    End Function
+
     ' ExtensionItem.TranslateAddress into a new Address: "result: canonical / dialable"
     Public Function ThroughExtension(ByVal value As String) As String
         Dim a As New Address
@@ -64,8 +73,8 @@ Public Class NumberTranslationTests
         Country(33, "G", "0FG", "00EFG")
         Country(44, "G", "0FG", "00EFG")
         Country(1, "G", "1FG", "011EFG")
-        Location(Paris, 33, "1", "0")
-        Location(NewYork, 1, "212", "9")
+        Location(Paris, 33, "1", "0", "0")
+        Location(NewYork, 1, "212", "9", "8")
         If current <> 0 Then
             Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(Telephony & "\Locations")
                 key.SetValue("CurrentID", current, RegistryValueKind.DWord)
@@ -85,14 +94,14 @@ Public Class NumberTranslationTests
         End Using
     End Sub
 
-    ' The same code serves for outside and long-distance access, as on a PBX line
-    Private Shared Sub Location(ByVal id As Integer, ByVal country As Integer, ByVal area As String, ByVal access As String)
+    ' The outside access, and the access for long-distance calls
+    Private Shared Sub Location(ByVal id As Integer, ByVal country As Integer, ByVal area As String, ByVal access As String, ByVal longDistance As String)
         Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(Telephony & "\Locations\Location" & id)
             key.SetValue("ID", id, RegistryValueKind.DWord)
             key.SetValue("Country", country, RegistryValueKind.DWord)
             key.SetValue("AreaCode", area)
             key.SetValue("OutsideAccess", access)
-            key.SetValue("LongDistanceAccess", access)
+            key.SetValue("LongDistanceAccess", longDistance)
         End Using
     End Sub
 
@@ -130,6 +139,10 @@ Public Class NumberTranslationTests
         Assert.Equal("False: 00441234 / 00441234", tel.SetAndTranslate(Outbound, "0044 1234"))
         ' A canonical number passes; a space is put after its country code
         Assert.Equal("True: +33 123456789 / 00123456789", tel.SetAndTranslate(Outbound, "+33123456789"))
+        ' A country code alone passes as it is
+        Assert.Equal("True: +33 / 00", tel.SetAndTranslate(Outbound, "+33"))
+        ' A 36xx service number is external and takes the outside access once
+        Assert.Equal($"03612 / 03612 / 3612 / {Outbound Or External}", tel.Numbers(Outbound, "3612"))
     End Sub
 
     <Fact>
@@ -146,7 +159,7 @@ Public Class NumberTranslationTests
     Public Sub OtherCountriesRulesFromNewYork()
         Dim tel As Dialing = LibraryAt(NewYork)
         ' Every setting comes from the location
-        Assert.Equal("1,212,9,9,1", tel.Settings())
+        Assert.Equal("1,212,9,8,1", tel.Settings())
         ' A number with its area in brackets is canonical in the country of the location; the
         ' same area is dialled by the same-area rule
         Assert.Equal($"+1 (212)555-1234 / 95551234 / 5551234 / {Outbound Or External}", tel.Numbers(Outbound, "(212) 555-1234"))
@@ -158,6 +171,8 @@ Public Class NumberTranslationTests
         ' FORCELD dials even the same area by the long-distance rule
         Setting("FORCELD", "1")
         Assert.Equal("True: +1 (212)555-1234 / 912125551234", tel.SetAndTranslate(Outbound, "(212) 555-1234"))
+        ' ... also after the Address is emptied
+        Assert.Equal("+1 (212)555-1234 / 912125551234", tel.AfterEmpty(Outbound, "(212) 555-1234", "(212) 555-1234"))
         Setting("FORCELD", Nothing)
     End Sub
 
