@@ -308,7 +308,7 @@ Public Class ExtensionItem
 			' The Voicemail system may not yet be ready to give the Voicemail number.
 			' It may take some time before we are able to read it.
 			If mvarVMNumber Is Nothing OrElse mvarVMNumber.Length = 0 Then
-                mvarVMNumber = OxoUserProfile.vmailNumber
+                If Not OxoUserProfile Is Nothing Then mvarVMNumber = OxoUserProfile.vmailNumber
             End If
 			VMNumber = mvarVMNumber
 		End Get
@@ -471,7 +471,7 @@ Public Class ExtensionItem
         Get
             ' Falls back to LineName when no address is set; OnUserInformation sets it from the
             ' switch.
-            If mvarAddress.Length = 0 Then
+            If Len(mvarAddress) = 0 Then
                 Address = mvarLineName
             Else
                 Address = mvarAddress
@@ -1138,6 +1138,7 @@ Public Class ExtensionItem
                         'Case of call consultations, the callrefs are not zero. If the consultee hangs up,
                         'the onstaticstate event will miss it. We prevent this misfortune with the following loop
                         For i As Integer = 0 To EvtcallState.content.Length - 1
+                            If EvtcallState.content(i) Is Nothing Then Continue For
                             Flag = False
                             For Each CurCallItem In CallItems
                                 If CurCallItem.CallID = EvtcallState.content(i).callRef Then
@@ -1186,13 +1187,14 @@ Public Class ExtensionItem
 
                             If Not (CurCallItem Is Nothing) Then
                                 For i As Integer = 0 To EvtcallState.content.Length - 1
+                                    If EvtcallState.content(i) Is Nothing Then Continue For
                                     If EvtcallState.content(i).callRef = CurCallItem.CallID Then
                                         FlagIsPresent = True
                                     End If
                                     If (CurCallItem.AssociatedConsultationCall Is Nothing) = False Then
                                         If EvtcallState.content(i).callRef = CurCallItem.AssociatedConsultationCall.CallID Then
                                             FlagIsPresentConsult = True
-                                            Exit For
+                                            If FlagIsPresent Then Exit For
                                         End If
                                     End If
                                 Next

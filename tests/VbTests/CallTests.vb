@@ -131,6 +131,12 @@ Public Class CallTests
         Assert.Same(consultation, first.AssociatedConsultationCall)
         InState(l(2), States.CallStateAlerting).Answer()
         Assert.True(TestPbx.WaitFor(Function() first.State = States.CallStateConsultationConnected))
+        ' A list giving the consultation before the call it consults leaves that call as it is
+        Dim capabilities As Integer = first.Capabilities
+        Send("alice", "e_callState", List(Entry(consultation.CallID, "102", CallState.active), Entry(first.CallID, "101", CallState.held)))
+        Threading.Thread.Sleep(300)
+        Assert.NotEqual(0, capabilities)
+        Assert.Equal(capabilities, first.Capabilities)
         ' The consulted party hangs up: the first call is plainly on hold, and is taken back
         l(2).CallItems("0").Clear()
         Assert.True(TestPbx.WaitFor(Function() first.State = States.CallStateOnHold AndAlso l(0).CallItems.Count = 1))
@@ -226,8 +232,8 @@ Public Class CallTests
     Public Sub CallStateListAddsNamedCallsAndDropsVanishedOnes()
         Dim alice As ExtensionItem = Lines("alice")(0)
         Dim unbound As CallItem = alice.CallItems.Add()
-        ' A call with a number gets an item; a bare one does not
-        Send("alice", "e_callState", List(Entry(9101, "102", CallState.ringingIncoming), Entry(9102, "", CallState.ringingIncoming)))
+        ' A call with a number gets an item; a bare one does not, nor an empty entry
+        Send("alice", "e_callState", List(Entry(9101, "102", CallState.ringingIncoming), Nothing, Entry(9102, "", CallState.ringingIncoming)))
         Assert.True(TestPbx.WaitFor(Function() alice.CallItems.Count = 2 AndAlso alice.CallItems("1").State = States.CallStateAlerting))
         Assert.Equal(9101L, alice.CallItems("1").CallID)
         ' A shorter list: the call gone from it goes, the item not yet bound stays

@@ -59,6 +59,16 @@ Public Class MonitoringTests
         Dim reused As ExtensionItem = Nothing
         TestPbx.NewSession().ExtensionItems.Add("bob", "2222", reused, known)
         Assert.Equal(known, reused.session.SessionID)
+        ' A line set up by hand on the session has no number from a login: it goes by its name
+        Dim byHand As New ExtensionItem()
+        byHand.SwitchInfo = "127.0.0.1"
+        byHand.SwitchPort = TestPbx.Port
+        byHand.SwitchEvtPort = TestPbx.Port
+        byHand.LineName = "bob"
+        byHand.session.SessionID = known
+        Monitored(byHand)
+        Assert.Equal("bob", byHand.Address)
+        byHand.MonitorStop()
 
         ' The PBX forgets the session: the subscription answers 55 and the line logs in again.
         TestPbx.Server.Pbx.CloseSession(known)

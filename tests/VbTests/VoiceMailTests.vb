@@ -64,6 +64,8 @@ Public Class VoiceMailTests
         Dim ext As ExtensionItem = TestPbx.Line("alice", "1111")
         MonitoringTests.Monitored(ext)
         Assert.Equal("500", ext.VMNumber)
+        ' A line not logged in has no user profile, and so no number yet
+        Assert.True(String.IsNullOrEmpty(New ExtensionItem().VMNumber))
         Dim mm As MessagesManager = ext.MessagesManager
         Dim states As List(Of State) = VoiceMailTests.States(mm)
         mm.Login("1515", "alice")
