@@ -58,9 +58,9 @@ Public Class ExtensionItems
             Dim fAlreadyAdded As Boolean
             fAlreadyAdded = False
 
-            'check already added UserLogins
+            'check already added UserLogins, regardless of case as the collection keys are
             For Each Ext_It In mCol
-                If Ext_It.UserLogin = UserLogin Then
+                If StrComp(Ext_It.UserLogin, UserLogin, CompareMethod.Text) = 0 Then
                     fAlreadyAdded = True
                     Ext_It.UserPassword = UserPassword
                     If SessionID <> "" Then
@@ -213,8 +213,9 @@ Public Class ExtensionItems
         End Get
 
         Set(ByVal Value As String)
-            ' Val turns the text into a 1-based index, so "2" means the second item.
-            If Not mCol.Item(Val(Value)) Is Nothing Then
+            ' Val turns the text into a 1-based index, so "2" means the second item; an index
+            ' outside the collection is ignored.
+            If Val(Value) >= 1 And Val(Value) <= mCol.Count Then
                 mvarPreferredEntryID = Value
             End If
         End Set
@@ -227,8 +228,9 @@ Public Class ExtensionItems
         End Get
 
         Set(ByVal Value As String)
-            ' Here the text is used as a collection key, not as an index.
-            If Not mCol.Item(Value) Is Nothing Then
+            ' Here the text is used as a collection key, not as an index; an unknown key is
+            ' ignored.
+            If mCol.Contains(Value) Then
                 mvarAssociatedEntryID = Value
             End If
         End Set
