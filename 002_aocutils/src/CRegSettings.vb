@@ -225,13 +225,17 @@ Public Class CRegSettings
 
 
             Dim hKeyS As Microsoft.Win32.RegistryKey = FKey.OpenSubKey(SubKey(Section), True)
-            If Key = "*" Then Key = ""
-            hKeyS.DeleteValue(Key)
-            hKeyS.Close()
+            If Not hKeyS Is Nothing Then
+                If Key = "*" Then Key = ""
+                hKeyS.DeleteValue(Key)
+                hKeyS.Close()
+            End If
         Else
             Dim hKeyS As Microsoft.Win32.RegistryKey = FKey.OpenSubKey(SubKey(vbNullString), True)
-            hKeyS.DeleteValue(Section)
-            hKeyS.Close()
+            If Not hKeyS Is Nothing Then
+                hKeyS.DeleteValue(Section)
+                hKeyS.Close()
+            End If
 
         End If
 
@@ -242,7 +246,7 @@ Public Class CRegSettings
     Function IsUserAdmin(ByVal hKey As Integer, ByVal AppName As String, ByVal Section As String) _
               As Boolean
         Dim FKey As Microsoft.Win32.RegistryKey = Nothing
-        convertWIN322NETRegistryKey(m_HKey, FKey)
+        convertWIN322NETRegistryKey(hKey, FKey)
         Try
 
             ' Opening the Software key for writing shows whether the user may write there. Only a
@@ -300,7 +304,7 @@ Public Class CRegSettings
 
         ' Returns value of a registry key
         ' value from lpName param or Default param
-        GetSettingLong = -1
+        If Len(strDefault) Then GetSettingLong = CInt(strDefault) Else GetSettingLong = -1
 
         Dim hKey As RegistryKey
         Dim FKey As RegistryKey = Nothing
@@ -308,7 +312,8 @@ Public Class CRegSettings
 
 
         hKey = Nothing
-        ' A failure to open the key is ignored, and the method returns -1.
+        ' A failure to open the key is ignored, and the method returns the default, or -1 when
+        ' none is given.
         Try
             hKey = FKey.OpenSubKey(SubKey(Section), False)
             If Key = "*" Then Key = vbNullString
@@ -317,7 +322,7 @@ Public Class CRegSettings
         End Try
 
         If Not hKey Is Nothing Then
-            If hKey.GetValue(Key) <> Nothing Then
+            If CStr(hKey.GetValue(Key)) <> "" Then
                 ' This conversion is outside the Try, so text that CInt cannot convert raises an
                 ' exception to the caller.
                 GetSettingLong = CInt(hKey.GetValue(Key))
@@ -349,9 +354,8 @@ Public Class CRegSettings
             hKey = FKey.OpenSubKey(SubKey(Section), False)
             If Key = "*" Then Key = vbNullString
             If Not hKey Is Nothing Then
-                ' An empty string compares equal to Nothing here, so an empty stored value returns
-                ' strDefault as if it were missing.
-                If hKey.GetValue(Key) <> Nothing Then
+                ' An empty stored value returns strDefault as if it were missing.
+                If CStr(hKey.GetValue(Key)) <> "" Then
                     ' A non-string value, such as a DWORD, is converted to its text form.
                     theValue = CType(hKey.GetValue(Key), String)
                 End If

@@ -28,9 +28,15 @@ Public Class RegSettingsTests
         Assert.Equal("8080", reg.GetSettingLongFromHKey(HKCU, "RegJob2", "Line", "Port"))
         Assert.Equal(8080, reg.GetSettingLong("Line", "Port"))
         Assert.Equal(-1, reg.GetSettingLong("Line", "Missing"))
+        Assert.Equal(5, reg.GetSettingLong("Line", "Missing", "5"))
+        ' A stored numeric zero is a value, not a missing one
+        Registry.CurrentUser.OpenSubKey("Software\Lormevan\RegJob2\Line", True).SetValue("Zero", 0)
+        Assert.Equal(0, reg.GetSettingLong("Line", "Zero"))
+        Assert.Equal("0", reg.GetSetting("Line", "Zero", "none"))
         Assert.True(reg.bGetSetting("Line", "Port"))
         Assert.Equal(8080S, reg.iGetSetting("Line", "Port"))
         Assert.True(reg.DeleteKey(HKCU, "RegJob2", "Line", "Port"))
+        Assert.True(reg.DeleteKey(HKCU, "RegJob2", "NoSuchSection", "Port"))
         Assert.Equal("", reg.GetSetting("Line", "Port"))
         Assert.True(reg.IsUserAdmin(HKCU, "RegJob2", "Line"))
     End Sub
