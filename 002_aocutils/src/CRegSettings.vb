@@ -68,9 +68,9 @@ Public Class CRegSettings
     '--HKEY_DYN_DATA 
     '--HKEY_PERFORMANCE_DATA
 
-    Private Declare Ansi Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
-    Private Declare Ansi Function RegQueryValueEx Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Long, ByRef lpcbData As Integer) As Integer
-    Private Declare Ansi Function RegCloseKey Lib "advapi32.dll" Alias "RegCloseKey" (ByVal hKey As Integer) As Integer
+    Private Declare Ansi Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As IntPtr, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As IntPtr) As Integer
+    Private Declare Ansi Function RegQueryValueEx Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As IntPtr, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Long, ByRef lpcbData As Integer) As Integer
+    Private Declare Ansi Function RegCloseKey Lib "advapi32.dll" Alias "RegCloseKey" (ByVal hKey As IntPtr) As Integer
 
 
     Enum CST_HKEY
@@ -505,7 +505,7 @@ BadReadReg:
 
 
         Dim result As Long
-        Dim hKeyResult As Long
+        Dim hKeyResult As IntPtr
         Dim resultType As Long
         Dim resultData As Long
         Dim sizeOfResultData As Long
@@ -513,7 +513,7 @@ BadReadReg:
         ' 4 is the byte size of a DWORD, given to the query as the buffer length.
         sizeOfResultData = 4
 
-        If RegOpenKeyEx(hKey, KeyName, REG_OPTION_NON_VOLATILE, KEY_READ, hKeyResult) = ERROR_SUCCESS Then
+        If RegOpenKeyEx(New IntPtr(hKey), KeyName, REG_OPTION_NON_VOLATILE, KEY_READ, hKeyResult) = ERROR_SUCCESS Then
             If RegQueryValueEx(hKeyResult, ValueName, REG_OPTION_RESERVED, resultType, resultData, sizeOfResultData) _
               = ERROR_SUCCESS Then
 

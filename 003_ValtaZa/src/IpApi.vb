@@ -68,8 +68,8 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 #Region " Import DLLs "
 
     ' API functions
-    Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
-    Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
+    Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As IntPtr, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As IntPtr) As Integer
+    Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As IntPtr) As Integer
     Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As Integer
     Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As Long) As Long
     Declare Function TestWave Lib "UASig.dll" (ByVal lWave As Integer) As Integer
@@ -734,7 +734,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim nTables As Integer
 
 
-        Dim HkeyRead As Integer
+        Dim HkeyRead As IntPtr
         Dim RetCodeRead As Integer
         Dim baseregKey As String, subKey As String
         Dim retVal As String = String.Empty
@@ -777,7 +777,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 ' &H80000001 is HKEY_CURRENT_USER. If the AbersOff key exists, the open succeeds
                 ' and the IP_API board stack is chosen. Any failure to open it, including a
                 ' missing key, selects ABERS.
-                RetCodeRead = RegOpenKeyEx(&H80000001, subKey, 0, KEY_READ, HkeyRead)
+                RetCodeRead = RegOpenKeyEx(New IntPtr(&H80000001), subKey, 0, KEY_READ, HkeyRead)
 
                 If RetCodeRead <> 0 Then
                     ' Set IP library mode to ABERS

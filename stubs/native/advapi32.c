@@ -1,7 +1,8 @@
 /* Stand-in for the registry calls of Windows' advapi32.dll (RegOpenKeyExA, RegQueryValueExA,
  * RegCloseKey). It reads the registry that Mono keeps in files: a key is a folder with a
  * lower-cased name holding values.xml. LocalMachine lies under $MONO_REGISTRY_PATH or
- * /etc/mono/registry, CurrentUser under $HOME/.mono/registry. Only DWORD values are read. */
+ * /etc/mono/registry, CurrentUser under $HOME/.mono/registry. Only DWORD values are read. Key
+ * handles are pointer-sized, as HKEY is on Windows. */
 #include <ctype.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -34,7 +35,7 @@ static int root_dir(unsigned int hkey, char *buf, size_t n)
     return 1;
 }
 
-int RegOpenKeyExA(int hKey, const char *subKey, int options, int sam, int *result)
+int RegOpenKeyExA(intptr_t hKey, const char *subKey, int options, int sam, intptr_t *result)
 {
     char path[4096];
     struct stat st;
@@ -62,7 +63,7 @@ int RegOpenKeyExA(int hKey, const char *subKey, int options, int sam, int *resul
     return ERROR_FILE_NOT_FOUND;
 }
 
-int RegQueryValueExA(int hKey, const char *name, int reserved, int *type, int64_t *data, int *cbData)
+int RegQueryValueExA(intptr_t hKey, const char *name, int reserved, int *type, int64_t *data, int *cbData)
 {
     char path[4200], pattern[512], *text, *p;
     FILE *f;
@@ -97,7 +98,7 @@ int RegQueryValueExA(int hKey, const char *name, int reserved, int *type, int64_
     return rc;
 }
 
-int RegCloseKey(int hKey)
+int RegCloseKey(intptr_t hKey)
 {
     if (hKey < 1 || hKey > MAX_KEYS || !keys[hKey - 1])
         return ERROR_INVALID_HANDLE;
