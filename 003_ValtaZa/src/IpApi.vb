@@ -70,8 +70,8 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ' API functions
     Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As IntPtr, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As IntPtr) As Integer
     Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As IntPtr) As Integer
-    Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As Integer
-    Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As Long) As Long
+    Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As IntPtr
+    Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As IntPtr) As Integer
     Declare Function TestWave Lib "UASig.dll" (ByVal lWave As Integer) As Integer
     Declare Sub CloseTSCIP Lib "UASig.dll" ()
     Declare Sub LoadAudioProperties Lib "UASig.dll" (ByVal lpAudioFileName As String)

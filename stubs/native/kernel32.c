@@ -2,8 +2,9 @@
  * GetPrivateProfileStringA). LoadLibraryA loads a library from the application's directory, the
  * one that holds this stand-in, under the name Mono gives it there (X.dll is libX.so); as on
  * Windows, a library loaded twice keeps one handle and a count of loads, and FreeLibrary unloads
- * it after the last. GetPrivateProfileStringA reads a real INI file; a bare file name lies in
- * the Windows directory, which $WINDIR names, as on Windows. */
+ * it after the last; the handle is pointer-sized, as HMODULE is. GetPrivateProfileStringA reads
+ * a real INI file; a bare file name lies in the Windows directory, which $WINDIR names, as on
+ * Windows. */
 #define _GNU_SOURCE
 #include <ctype.h>
 #include <dlfcn.h>
@@ -19,7 +20,7 @@
 static void *libs[MAX_LIBS];
 static int loads[MAX_LIBS];
 
-int LoadLibraryA(const char *name)
+intptr_t LoadLibraryA(const char *name)
 {
     Dl_info self;
     char path[4096], *slash;
@@ -50,7 +51,7 @@ int LoadLibraryA(const char *name)
     return i + 1;
 }
 
-int64_t FreeLibrary(int64_t module)
+int FreeLibrary(intptr_t module)
 {
     if (module < 1 || module > MAX_LIBS || !libs[module - 1])
         return 0;
