@@ -155,13 +155,14 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     End Sub
 
     ''' <summary>
-    ''' The timer is unregistered whatever the disposing flag, and m_disposed makes later calls do
-    ''' nothing.
+    ''' The timer is unregistered and its wait event closed whatever the disposing flag, and
+    ''' m_disposed makes later calls do nothing.
     ''' </summary>
     Private Overloads Sub Dispose(ByVal disposing As Boolean)
         If Not (Me.m_disposed) Then
             If (disposing) Then
                 ' Release all managed resources here
+                m_IPPhoneForm.Dispose()
             End If
             ' Release all unmanaged resources here
 
@@ -169,6 +170,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 m_IpAPITimerProcHandle.Unregister(Nothing)
                 m_IpAPITimerProcHandle = Nothing
             End If
+            m_IpAPITimerEvt.Close()
 
         End If
         Me.m_disposed = True
@@ -541,6 +543,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             If (m_Hlibrary) Then
                 MyGLog.Add(3, 1, 4, "- FreeLibrary - In ")
                 FreeLibrary(m_Hlibrary)
+                m_Hlibrary = 0
                 MyGLog.Add(3, 1, 4, "- FreeLibrary - Out ")
             End If
 
@@ -548,6 +551,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 m_MyHandset.ReleaseCapture()
                 m_MyHandset = Nothing
             End If
+            IPSetClose = True
 
 
         Catch ex As Exception
@@ -826,6 +830,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 ' FreeLibrary , if loaded
                 If (m_Hlibrary) Then
                     FreeLibrary(m_Hlibrary)
+                    m_Hlibrary = 0
                 End If
                 retCode = cIpStack
             End If
