@@ -115,8 +115,8 @@ Public Class Session
     <DispId(3)> _
     Public Function Disconnect(ByRef ApplicationName As String) As Boolean
 
-        ' Never assigns its result, so it returns False. Dropping the extensions makes the next
-        ' ExtensionItems read rebuild them and recheck the release.
+        ' Returns True once the extensions are dropped, False on an exception. Dropping them makes
+        ' the next ExtensionItems read rebuild them and recheck the release.
         MyGLog.Add(Assembly.ValtaZa, Severity.Trace, Category.Monitor, "Begin Function Session Disconnect")
 
         Try
@@ -124,6 +124,7 @@ Public Class Session
                 mvarExtensionItems.RemoveAll()
                 mvarExtensionItems = Nothing
             End If
+            Disconnect = True
         Catch ex As Exception
             MyGLog.Add(Assembly.ValtaZa, Severity.OSError, AocCommon.Category.AppError, ex.ToString)
         End Try

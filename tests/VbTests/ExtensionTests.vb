@@ -25,7 +25,7 @@ Public Class ExtensionTests
         Assert.Same(alice, session.ExtensionItems(1))
         session.ExtensionItems.Remove("alice")
         Assert.Equal(1, session.ExtensionItems.Count)
-        session.Disconnect("test")
+        Assert.True(session.Disconnect("test"))
         Assert.Equal(0, session.ExtensionItems.Count)
     End Sub
 
