@@ -66,4 +66,27 @@ Public Class ConfigurationTests
         Assert.Equal(-1, config.PreferredLine)
     End Sub
 
+    <Fact>
+    Public Sub ProxySettingsFollowTheConfigFileAndTheGivenParameters()
+        Dim dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "proxyconf-" & TestPbx.Port)).FullName
+        Dim conf As String = IO.Path.Combine(dir, "valtaZa.dll.config")
+        Dim before As String = IO.Directory.GetCurrentDirectory()
+        IO.Directory.SetCurrentDirectory(dir)
+        Try
+            ' A customized proxy with no port and no bypasslocal flag: the address's own port
+            IO.File.WriteAllText(conf, "<configuration><assemblySettings><add key=""usedefaultproxy"" value=""false""/>" &
+                                 "<add key=""usecustomizedproxy"" value=""true""/><add key=""proxyaddress"" value=""proxy.local""/></assemblySettings></configuration>")
+            Dim settings As New ValtaZa.Configuration.ProxySettings
+            Assert.Equal("http://proxy.local/", settings.Proxy.Address.ToString())
+            ' The file is let go once read
+            IO.File.Open(conf, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None).Close()
+
+            Assert.True(settings.SetProxyParameters("proxy.local", 3128, "user", "pw"))
+            Assert.Equal("user", CType(settings.Proxy.Credentials, Net.NetworkCredential).UserName)
+        Finally
+            IO.Directory.SetCurrentDirectory(before)
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class

@@ -22,8 +22,8 @@ Namespace Configuration
         Default Public ReadOnly Property Item(ByVal key As String) As String
             Get
                 Dim value As String = String.Empty
-                If Not (Me.settings Is Nothing) Then
-                    ' A missing key gives Nothing, while a failed load gives String.Empty.
+                ' A missing key, like a failed load, gives String.Empty.
+                If Not (Me.settings Is Nothing) AndAlso Me.settings.Contains(key) Then
                     value = Me.settings(key)
                 End If
                 Return value
@@ -46,10 +46,11 @@ Namespace Configuration
 				' directory means no settings.
 				Dim confPath As String = Path.Combine(Directory.GetCurrentDirectory(), "valtaZa.dll.config")
 				Dim docSettings As New XmlDocument
-				Dim confReader As New XmlTextReader(confPath)
-				' No resolver, so DTDs or external entities named in the file are never fetched.
-				confReader.XmlResolver = Nothing
-				docSettings.Load(confReader)
+				Using confReader As New XmlTextReader(confPath)
+					' No resolver, so DTDs or external entities named in the file are never fetched.
+					confReader.XmlResolver = Nothing
+					docSettings.Load(confReader)
+				End Using
 				Dim nl As XmlNodeList = docSettings.GetElementsByTagName("assemblySettings")
 				For Each docNode As XmlNode In nl
 					If docNode.LocalName = "assemblySettings" Then

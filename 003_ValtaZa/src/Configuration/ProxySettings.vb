@@ -71,7 +71,7 @@ Namespace Configuration
                 ElseIf bCustomizedProxy Then
                     ' With an empty address, m_Proxy is not assigned.
                     If strProxyAddress.Length <> 0 Then
-                        If iProxyPort > -1 Then
+                        If iProxyPort > 0 Then
                             Dim strProxyURI As String = "http://" & strProxyAddress & ":" & iProxyPort & "/"
                             m_Proxy = New WebProxy(strProxyURI, bBypassProxyForLocalAddr)
                         Else
@@ -123,7 +123,7 @@ Namespace Configuration
                 ' not raised.
                 If (Not m_strProxyAddress.Length = 0) And (Not m_iProxyPort = 0) Then
                     m_Proxy = New WebProxy(m_strProxyAddress, m_iProxyPort)
-                    If (m_strProxyLogin.Length = 0) Then
+                    If (m_strProxyLogin.Length <> 0) Then
                         m_Proxy.Credentials = New NetworkCredential(m_strProxyLogin, m_strProxyPassword)
                     End If
                     RaiseEvent ProxyChange(Me, New EventArgs)
