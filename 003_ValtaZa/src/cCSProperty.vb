@@ -76,10 +76,10 @@ Public Class cCSProperty
     ''' </summary>
     Protected Sub SaveReg(ByVal valdata As Object)
         Try
-            Dim hKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(mvarRegKey)
+            Using hKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(mvarRegKey)
 
-            hKey.SetValue(mvarRegValue, valdata)
-            hKey.Close()
+                hKey.SetValue(mvarRegValue, valdata)
+            End Using
         Catch ex As Exception
 
         End Try
@@ -92,10 +92,10 @@ Public Class cCSProperty
     ''' </summary>
     Public Sub SaveReg()
         Try
-            Dim hKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(mvarRegKey)
+            Using hKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(mvarRegKey)
 
-            hKey.SetValue(mvarRegValue, mvarRegValueData)
-            hKey.Close()
+                hKey.SetValue(mvarRegValue, mvarRegValueData)
+            End Using
         Catch ex As Exception
 
         End Try

@@ -283,7 +283,7 @@ Friend Module modwiz
 		' Collection indexes start at 1. Each item is tried on its own, and a failure is swallowed
 		' so the remaining items are still processed.
 		For i = 1 To col.Count
-			tmp = sSubKeyRef & "\" & col.Item(i)
+			tmp = col.Item(i)
 			Try
                 key = pKey.OpenSubKey(sSubKeyRef, True)
                 If Not key Is Nothing Then
@@ -370,8 +370,8 @@ Friend Module modwiz
 	End Function
 	
 	''' <summary>
-	''' The result is True whenever sSubKeyRef opens. The value lookup can only set True again, so
-	''' sSubKey never turns the result into False.
+	''' The result is True when sSubKeyRef opens and, if sSubKey is given, that value exists
+	''' under it.
 	''' </summary>
 	Public Function IsKeyExist(ByRef lPredefinedKey As Integer, ByRef sSubKeyRef As String, Optional ByRef sSubKey As String = "") As Boolean
 		Dim lResult As Boolean
@@ -394,8 +394,8 @@ Friend Module modwiz
 
                 Dim v As String
                 v = k.GetValue(sSubKey)
-                If Not v Is Nothing Then
-                    lResult = True
+                If v Is Nothing Then
+                    lResult = False
                 End If
 
             End If
@@ -460,6 +460,7 @@ Friend Module modwiz
 			k = pKey.CreateSubKey(sNewKeyName)
 			If Not k Is Nothing Then
 				k.SetValue(strValueName, strValue)
+				k.Close()
 			End If
 			
 		Catch e As Exception
