@@ -68,10 +68,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 #Region " Import DLLs "
 
     ' API functions
-    Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
-    Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
-    Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As Integer
-    Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As Long) As Long
+    Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As IntPtr, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As IntPtr) As Integer
+    Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As IntPtr) As Integer
+    Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As IntPtr
+    Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As IntPtr) As Integer
     Declare Function TestWave Lib "UASig.dll" (ByVal lWave As Integer) As Integer
     Declare Sub CloseTSCIP Lib "UASig.dll" ()
     Declare Sub LoadAudioProperties Lib "UASig.dll" (ByVal lpAudioFileName As String)
@@ -155,13 +155,14 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     End Sub
 
     ''' <summary>
-    ''' The timer is unregistered whatever the disposing flag, and m_disposed makes later calls do
-    ''' nothing.
+    ''' The timer is unregistered and its wait event closed whatever the disposing flag, and
+    ''' m_disposed makes later calls do nothing.
     ''' </summary>
     Private Overloads Sub Dispose(ByVal disposing As Boolean)
         If Not (Me.m_disposed) Then
             If (disposing) Then
                 ' Release all managed resources here
+                m_IPPhoneForm.Dispose()
             End If
             ' Release all unmanaged resources here
 
@@ -169,6 +170,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 m_IpAPITimerProcHandle.Unregister(Nothing)
                 m_IpAPITimerProcHandle = Nothing
             End If
+            m_IpAPITimerEvt.Close()
 
         End If
         Me.m_disposed = True
@@ -541,6 +543,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             If (m_Hlibrary) Then
                 MyGLog.Add(3, 1, 4, "- FreeLibrary - In ")
                 FreeLibrary(m_Hlibrary)
+                m_Hlibrary = 0
                 MyGLog.Add(3, 1, 4, "- FreeLibrary - Out ")
             End If
 
@@ -548,6 +551,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 m_MyHandset.ReleaseCapture()
                 m_MyHandset = Nothing
             End If
+            IPSetClose = True
 
 
         Catch ex As Exception
@@ -734,7 +738,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim nTables As Integer
 
 
-        Dim HkeyRead As Integer
+        Dim HkeyRead As IntPtr
         Dim RetCodeRead As Integer
         Dim baseregKey As String, subKey As String
         Dim retVal As String = String.Empty
@@ -777,7 +781,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 ' &H80000001 is HKEY_CURRENT_USER. If the AbersOff key exists, the open succeeds
                 ' and the IP_API board stack is chosen. Any failure to open it, including a
                 ' missing key, selects ABERS.
-                RetCodeRead = RegOpenKeyEx(&H80000001, subKey, 0, KEY_READ, HkeyRead)
+                RetCodeRead = RegOpenKeyEx(New IntPtr(&H80000001), subKey, 0, KEY_READ, HkeyRead)
 
                 If RetCodeRead <> 0 Then
                     ' Set IP library mode to ABERS
@@ -826,6 +830,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 ' FreeLibrary , if loaded
                 If (m_Hlibrary) Then
                     FreeLibrary(m_Hlibrary)
+                    m_Hlibrary = 0
                 End If
                 retCode = cIpStack
             End If
