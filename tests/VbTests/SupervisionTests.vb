@@ -399,6 +399,7 @@ Public Class SupervisionTests
                             DeviceChange("105", Sv.AlcDeviceStatus.MODIFIED)})
         Dim dnd As New Sv.AlcStaticStateEx()
         dnd.doNotDisturbActivatedSpecified = True
+        dnd.doNotDisturbActivated = True
         Dim unknown As Sv.Supervision = LineState(Nothing, dnd)
         unknown.number = "106"
         listener.OnSupervisions({unknown})
@@ -431,8 +432,14 @@ Public Class SupervisionTests
         unanswered.answeredSpecified = True
         d.UpdateDevice(LineState(CallOf(Sv.CallState.ringingOutgoing, unanswered), Nothing))
         Assert.Equal(St.Idle Or St.Internal Or St.Outgoing, d.State)
+        d.UpdateDevice(LineState(CallOf(Sv.CallState.ringingIncoming), Nothing))
+        Assert.Equal(St.Alerted Or St.Internal Or St.Incoming, d.State)
         Dim outOfService As New Sv.AlcStaticStateEx()
+        outOfService.outOfServiceLogicSpecified = True
         outOfService.outOfServicePhysicSpecified = True
+        d.UpdateDevice(LineState(Nothing, outOfService))
+        Assert.Equal(St.Idle, d.State)
+        outOfService.outOfServicePhysic = True
         d.UpdateDevice(LineState(Nothing, outOfService))
         Assert.Equal(St.OutOfService, d.State)
         d.UpdateDevice(LineState(Nothing, Nothing))
@@ -457,11 +464,19 @@ Public Class SupervisionTests
         Assert.Equal(Fwd.OnBusy, d.ForwardState)
         Assert.Equal("500", d.Destination)
         Assert.Equal("", d.NomadDestination)
+        Dim off As New Sv.AlcStaticStateEx()
+        off.doNotDisturbActivatedSpecified = True
+        d.UpdateDevice(LineState(Nothing, off))
+        Assert.Equal(Fwd.OnBusy, d.ForwardState)
+        Assert.Equal("500", d.Destination)
         Dim dnd As New Sv.AlcStaticStateEx()
         dnd.doNotDisturbActivatedSpecified = True
+        dnd.doNotDisturbActivated = True
         d.UpdateDevice(LineState(Nothing, dnd))
         Assert.Equal(Fwd.DoNotDisturb, d.ForwardState)
         Assert.Equal("", d.Destination)
+        d.UpdateDevice(LineState(Nothing, off))
+        Assert.Equal(Fwd.None, d.ForwardState)
         dnd.forwardState = Forwarded(Sv.AlcForwardType.ON_NO_ANSWER, Sv.AlcForwardTargetType.NUMBER, "102").forwardState
         d.UpdateDevice(LineState(Nothing, dnd))
         Assert.Equal(Fwd.OnDelay, d.ForwardState)

@@ -240,10 +240,11 @@ Public Class Device
                     If supervision.dynamicState.callType.redirectedSpecified Then
                     End If
                 Else
-                    ' Without a callType, only init and dialing keep their direction bits. Every
-                    ' other state is forced to Internal|Outgoing.
+                    ' Without a callType, only init, dialing and an incoming ring keep their
+                    ' direction bits. Every other state is forced to Internal|Outgoing.
                     Select Case supervision.dynamicState.callState
-                        Case SupervisionService.CallState.init, SupervisionService.CallState.dialing
+                        Case SupervisionService.CallState.init, SupervisionService.CallState.dialing, _
+                             SupervisionService.CallState.ringingIncoming
                         Case Else
                             StateNew = StateNew And Not DeviceStates.External
                             StateNew = StateNew Or DeviceStates.Internal
@@ -260,15 +261,15 @@ Public Class Device
         ' Held is always cleared, so State never reports Held after an update.
         StateNew = StateNew And Not DeviceStates.Held
         If Not (supervision.staticState Is Nothing) Then
-            ' Only the presence of either out-of-service flag is tested, not its value. Presence
-            ' alone replaces Idle, Busy and Alerted with OutOfService.
-            If supervision.staticState.outOfServiceLogicSpecified Then
+            ' Either out-of-service flag, present and set, replaces Idle, Busy and Alerted with
+            ' OutOfService.
+            If supervision.staticState.outOfServiceLogicSpecified AndAlso supervision.staticState.outOfServiceLogic Then
                 StateNew = StateNew Or DeviceStates.OutOfService
                 StateNew = StateNew And Not DeviceStates.Idle
                 StateNew = StateNew And Not DeviceStates.Busy
                 StateNew = StateNew And Not DeviceStates.Alerted
             End If
-            If supervision.staticState.outOfServicePhysicSpecified Then
+            If supervision.staticState.outOfServicePhysicSpecified AndAlso supervision.staticState.outOfServicePhysic Then
                 StateNew = StateNew Or DeviceStates.OutOfService
                 StateNew = StateNew And Not DeviceStates.Idle
                 StateNew = StateNew And Not DeviceStates.Busy
@@ -308,10 +309,10 @@ Public Class Device
             'no Campon
             If supervision.staticState.campOnActivatedSpecified Then
             End If
-            ' The presence of do-not-disturb clears every forward type, every target bit and the
-            ' destination. A forwardState block below clears DoNotDisturb again, so the flag
-            ' survives only when forwardState is Nothing.
-            If supervision.staticState.doNotDisturbActivatedSpecified Then
+            ' Do-not-disturb, present and set, clears every forward type, every target bit and the
+            ' destination; present and not set, it clears DoNotDisturb only. A forwardState block
+            ' below clears DoNotDisturb again, so the flag survives only when forwardState is Nothing.
+            If supervision.staticState.doNotDisturbActivatedSpecified AndAlso supervision.staticState.doNotDisturbActivated Then
                 ForwardNew = ForwardNew Or DeviceForwardStates.DoNotDisturb
                 ForwardNew = ForwardNew And Not DeviceForwardStates.Immediate
                 ForwardNew = ForwardNew And Not DeviceForwardStates.OnBusy
@@ -323,6 +324,8 @@ Public Class Device
                 ForwardNew = ForwardNew And Not DeviceForwardStates.Office2Number
                 ForwardNew = ForwardNew And Not DeviceForwardStates.OtherNumber
                 Destination = String.Empty
+            ElseIf supervision.staticState.doNotDisturbActivatedSpecified Then
+                ForwardNew = ForwardNew And Not DeviceForwardStates.DoNotDisturb
             End If
             If Not (supervision.staticState.forwardState Is Nothing) Then
                 If supervision.staticState.forwardState.durationSpecified Then
