@@ -283,9 +283,11 @@ Public Class Device
 
         ForwardNew = ForwardState
         If supervision.nomadModeSpecified Then
-            ' Cleared first. If the same non-empty nomad destination comes back, listeners get two
-            ' events: one for the clear and one for the reset.
-            NomadDestination = String.Empty
+            ' Cleared first unless a new nomad destination follows, so the same destination coming
+            ' back raises no event.
+            If supervision.nomadMode <> XmlNomadMode.activated OrElse supervision.Ext1 Is Nothing Then
+                NomadDestination = String.Empty
+            End If
             Select Case supervision.nomadMode
                 Case XmlNomadMode.activated
                     ForwardNew = ForwardNew Or DeviceForwardStates.Nomad
