@@ -232,6 +232,7 @@ Public Class SupervisionTests
             Dim local As Site = supervision.PbxList.GetSiteFromGuid(LocalGuid)
             Dim remoteSite As Site = supervision.PbxList.GetSiteFromGuid(RemoteGuid)
             Assert.Equal(2, supervision.PbxList.Count)
+            Assert.Equal({local, remoteSite}, supervision.PbxList.GetSites())
             Assert.Equal("Local PBX 127.0.0.1:" & TestPbx.Port & " Local", Describe(local))
             Assert.Equal("Remote PBX 127.0.0.1:" & (CInt(TestPbx.Port) + 1) & " Remote", Describe(remoteSite))
             Assert.Equal({"100 Martin Alice", "101 Durand Bob", "102 Reception "}, Devices(local))
@@ -278,7 +279,7 @@ Public Class SupervisionTests
             Assert.Equal(seen, remoteEvents.Count)
             Assert.Equal(St.Alerted Or St.Internal Or St.Incoming, DeviceOf(remoteSite, "200").State)
 
-            supervision.Disconnect()
+            Assert.True(supervision.Disconnect())
             Assert.Equal(0, supervision.PbxList.Count)
             Assert.True(TestPbx.WaitFor(Function() local.ConnectionStatus = ConnectionStatus.OutOfService))
         Finally
@@ -383,6 +384,19 @@ Public Class SupervisionTests
         Assert.True(connecting.Wait(5000))
         Assert.False(connecting.Result)
         Assert.Equal(ConnectionStatus.OutOfService, site.ConnectionStatus)
+    End Sub
+
+    ' A reachable site without event supervision connects through its pooling listener.
+    <Fact>
+    Public Sub ASiteThatIsReachedConnects()
+        Remote.Pbx.SupervisionEvents = False
+        Dim site As Site = NewSite(TestPbx.CentralServicesData, 1)
+        Try
+            Assert.True(site.Connect())
+        Finally
+            site.Disconnect()
+            Remote.Pbx.SupervisionEvents = True
+        End Try
     End Sub
 
     ' The PBX's device list changes (e_Devices) and the supervision of a number the site lacks.

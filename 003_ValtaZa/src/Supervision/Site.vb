@@ -472,7 +472,7 @@ Namespace Supervision
                 m_Listener = New Listeners.PoolingLocalListener(Me, Nothing)
             End If
 
-            m_Listener.Connect()
+            retval = m_Listener.Connect()
 
             Return retval
 

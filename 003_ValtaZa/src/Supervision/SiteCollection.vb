@@ -88,7 +88,7 @@ Namespace Supervision
 
 
         Public Overloads Function GetSites() As Site()
-            Dim Sites(m_Site.Count) As Site
+            Dim Sites(m_Site.Count - 1) As Site
             m_Site.CopyTo(Sites, 0)
             Return Sites
         End Function

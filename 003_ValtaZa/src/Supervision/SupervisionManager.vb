@@ -73,6 +73,7 @@ Public Class SupervisionManager
         PbxList.Disconnect()
 
         PbxList.ClearSites()
+        Return True
     End Function
 
     Public Function Disconnect(ByVal Site As String) As Boolean
