@@ -441,7 +441,7 @@ Namespace Supervision
 
                     Try
 
-                        assSimuListener = System.Reflection.Assembly.Load("SupervisionTestListener, 6.0.1001.0, NEUTRAL, fa3eb569296d0a40")
+                        assSimuListener = System.Reflection.Assembly.Load("SupervisionTestListener, Version=6.0.1001.0, Culture=neutral, PublicKeyToken=fa3eb569296d0a40")
 
                         If Not (assSimuListener Is Nothing) Then
                             typSimuListener = assSimuListener.GetType("Lormevan.Telephony.Pimphony.SupervisionTestListener.TestListener")
