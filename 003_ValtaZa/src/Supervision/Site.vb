@@ -564,7 +564,7 @@ Namespace Supervision
 
         Private Sub m_Listener_ConnectionStatus(ByVal sender As Object, ByVal CnxStatus As ConnectionStatusEventArgs) Handles m_Listener.ConnectionStatusChangeEventHandler
 
-            Me.ConnectionStatus = CnxStatus.ConnectionStatus
+            m_CnxStatus = CnxStatus.ConnectionStatus
 
             RaiseEvent ConnectionStatusChangeEventHandler(Me, CnxStatus)
 

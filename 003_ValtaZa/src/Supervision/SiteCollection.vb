@@ -203,6 +203,7 @@ Namespace Supervision
                 Dim ti As New TaskInfo(site1, ConnectionCommand.Connect, CnxMode)
                 ti.Handle = ThreadPool.RegisterWaitForSingleObject(wo, New WaitOrTimerCallback(AddressOf SitesConnectionManagementProc), ti, 0, True)
             Next
+            Return True
         End Function
         Public Function Disconnect() As Boolean
             Dim site1 As Site
@@ -213,7 +214,7 @@ Namespace Supervision
                 Dim ti As New TaskInfo(site1, ConnectionCommand.Disconnect, ConnectionMode.Pooling)
                 ti.Handle = ThreadPool.RegisterWaitForSingleObject(wo, New WaitOrTimerCallback(AddressOf SitesConnectionManagementProc), ti, 0, True)
             Next
-
+            Return True
         End Function
 
         ''' <summary>
@@ -297,7 +298,7 @@ Namespace Supervision
         ''' Every site whose GUID matches is disconnected and removed, each raising Deleted.
         ''' </summary>
         Private Sub m_AocCS_nodeDeletedEventHandler(ByVal sender As Object, ByVal oxoNode As aocCS.NodeEventArgs) Handles m_AocCS.nodeDeletedEventHandler
-            For Each site As Site In Me
+            For Each site As Site In GetSites()
                 If Not (site Is Nothing) Then
                     If (site.GUID.Equals(oxoNode.m_nodeGuid)) Then
                         site.Disconnect()
