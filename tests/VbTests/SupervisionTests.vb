@@ -232,6 +232,7 @@ Public Class SupervisionTests
             Dim local As Site = supervision.PbxList.GetSiteFromGuid(LocalGuid)
             Dim remoteSite As Site = supervision.PbxList.GetSiteFromGuid(RemoteGuid)
             Assert.Equal(2, supervision.PbxList.Count)
+            Assert.Equal({local, remoteSite}, supervision.PbxList.GetSites())
             Assert.Equal("Local PBX 127.0.0.1:" & TestPbx.Port & " Local", Describe(local))
             Assert.Equal("Remote PBX 127.0.0.1:" & (CInt(TestPbx.Port) + 1) & " Remote", Describe(remoteSite))
             Assert.Equal({"100 Martin Alice", "101 Durand Bob", "102 Reception "}, Devices(local))
@@ -278,7 +279,7 @@ Public Class SupervisionTests
             Assert.Equal(seen, remoteEvents.Count)
             Assert.Equal(St.Alerted Or St.Internal Or St.Incoming, DeviceOf(remoteSite, "200").State)
 
-            supervision.Disconnect()
+            Assert.True(supervision.Disconnect())
             Assert.Equal(0, supervision.PbxList.Count)
             Assert.True(TestPbx.WaitFor(Function() local.ConnectionStatus = ConnectionStatus.OutOfService))
         Finally
@@ -385,6 +386,19 @@ Public Class SupervisionTests
         Assert.Equal(ConnectionStatus.OutOfService, site.ConnectionStatus)
     End Sub
 
+    ' A reachable site without event supervision connects through its pooling listener.
+    <Fact>
+    Public Sub ASiteThatIsReachedConnects()
+        Remote.Pbx.SupervisionEvents = False
+        Dim site As Site = NewSite(TestPbx.CentralServicesData, 1)
+        Try
+            Assert.True(site.Connect())
+        Finally
+            site.Disconnect()
+            Remote.Pbx.SupervisionEvents = True
+        End Try
+    End Sub
+
     ' The PBX's device list changes (e_Devices) and the supervision of a number the site lacks.
     <Fact>
     Public Sub DeviceChangesAddRemoveAndModifyTheSiteDevices()
@@ -399,6 +413,7 @@ Public Class SupervisionTests
                             DeviceChange("105", Sv.AlcDeviceStatus.MODIFIED)})
         Dim dnd As New Sv.AlcStaticStateEx()
         dnd.doNotDisturbActivatedSpecified = True
+        dnd.doNotDisturbActivated = True
         Dim unknown As Sv.Supervision = LineState(Nothing, dnd)
         unknown.number = "106"
         listener.OnSupervisions({unknown})
@@ -431,8 +446,14 @@ Public Class SupervisionTests
         unanswered.answeredSpecified = True
         d.UpdateDevice(LineState(CallOf(Sv.CallState.ringingOutgoing, unanswered), Nothing))
         Assert.Equal(St.Idle Or St.Internal Or St.Outgoing, d.State)
+        d.UpdateDevice(LineState(CallOf(Sv.CallState.ringingIncoming), Nothing))
+        Assert.Equal(St.Alerted Or St.Internal Or St.Incoming, d.State)
         Dim outOfService As New Sv.AlcStaticStateEx()
+        outOfService.outOfServiceLogicSpecified = True
         outOfService.outOfServicePhysicSpecified = True
+        d.UpdateDevice(LineState(Nothing, outOfService))
+        Assert.Equal(St.Idle, d.State)
+        outOfService.outOfServicePhysic = True
         d.UpdateDevice(LineState(Nothing, outOfService))
         Assert.Equal(St.OutOfService, d.State)
         d.UpdateDevice(LineState(Nothing, Nothing))
@@ -457,11 +478,19 @@ Public Class SupervisionTests
         Assert.Equal(Fwd.OnBusy, d.ForwardState)
         Assert.Equal("500", d.Destination)
         Assert.Equal("", d.NomadDestination)
+        Dim off As New Sv.AlcStaticStateEx()
+        off.doNotDisturbActivatedSpecified = True
+        d.UpdateDevice(LineState(Nothing, off))
+        Assert.Equal(Fwd.OnBusy, d.ForwardState)
+        Assert.Equal("500", d.Destination)
         Dim dnd As New Sv.AlcStaticStateEx()
         dnd.doNotDisturbActivatedSpecified = True
+        dnd.doNotDisturbActivated = True
         d.UpdateDevice(LineState(Nothing, dnd))
         Assert.Equal(Fwd.DoNotDisturb, d.ForwardState)
         Assert.Equal("", d.Destination)
+        d.UpdateDevice(LineState(Nothing, off))
+        Assert.Equal(Fwd.None, d.ForwardState)
         dnd.forwardState = Forwarded(Sv.AlcForwardType.ON_NO_ANSWER, Sv.AlcForwardTargetType.NUMBER, "102").forwardState
         d.UpdateDevice(LineState(Nothing, dnd))
         Assert.Equal(Fwd.OnDelay, d.ForwardState)

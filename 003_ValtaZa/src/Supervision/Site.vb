@@ -441,7 +441,7 @@ Namespace Supervision
 
                     Try
 
-                        assSimuListener = System.Reflection.Assembly.Load("SupervisionTestListener, 6.0.1001.0, NEUTRAL, fa3eb569296d0a40")
+                        assSimuListener = System.Reflection.Assembly.Load("SupervisionTestListener, Version=6.0.1001.0, Culture=neutral, PublicKeyToken=fa3eb569296d0a40")
 
                         If Not (assSimuListener Is Nothing) Then
                             typSimuListener = assSimuListener.GetType("Lormevan.Telephony.Pimphony.SupervisionTestListener.TestListener")
@@ -472,7 +472,7 @@ Namespace Supervision
                 m_Listener = New Listeners.PoolingLocalListener(Me, Nothing)
             End If
 
-            m_Listener.Connect()
+            retval = m_Listener.Connect()
 
             Return retval
 
@@ -564,7 +564,7 @@ Namespace Supervision
 
         Private Sub m_Listener_ConnectionStatus(ByVal sender As Object, ByVal CnxStatus As ConnectionStatusEventArgs) Handles m_Listener.ConnectionStatusChangeEventHandler
 
-            Me.ConnectionStatus = CnxStatus.ConnectionStatus
+            m_CnxStatus = CnxStatus.ConnectionStatus
 
             RaiseEvent ConnectionStatusChangeEventHandler(Me, CnxStatus)
 
