@@ -385,6 +385,32 @@ Public Class SupervisionTests
         Assert.Equal(ConnectionStatus.OutOfService, site.ConnectionStatus)
     End Sub
 
+    ' A listener connects again after a disconnect.
+    <Theory>
+    <InlineData("PoolingLocal")>
+    <InlineData("PoolingRemote")>
+    <InlineData("HttpSoapEventRemote")>
+    Public Sub AListenerConnectsAgainAfterADisconnect(ByVal kind As String)
+        Dim unused As Object = Remote
+        Dim alice As ExtensionItem = Nothing
+        Dim site As Site = NewSite(TestPbx.CentralServicesData, If(kind = "PoolingLocal", 0, 1))
+        site.Supervision.Session = SupervisingSession(TestPbx.CentralServicesData, alice)
+        Dim listener As IListener = If(kind = "PoolingLocal", New PoolingLocalListener(site),
+                                    If(kind = "PoolingRemote", CType(New PoolingRemoteListener(site), IListener), New HttpSoapEventRemoteListener(site)))
+        Dim inService As Boolean = False
+        AddHandler listener.ConnectionStatusChangeEventHandler, Sub(sender As Object, e As ConnectionStatusEventArgs) inService = (e.ConnectionStatus = ConnectionStatus.InService)
+        Try
+            For i As Integer = 1 To 2
+                Task.Run(Function() listener.Connect())
+                Assert.True(TestPbx.WaitFor(Function() inService), "Connect " & i)
+                listener.Disconnect()
+                Assert.False(inService)
+            Next
+        Finally
+            listener.Dispose()
+        End Try
+    End Sub
+
     ' The PBX's device list changes (e_Devices) and the supervision of a number the site lacks.
     <Fact>
     Public Sub DeviceChangesAddRemoveAndModifyTheSiteDevices()

@@ -98,6 +98,7 @@ Namespace Supervision.Listeners
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If Not Me.m_disposed Then
                 If disposing Then
+                    EventStopSubscribe()
                 End If
             End If
             Me.m_disposed = True
@@ -227,9 +228,11 @@ Namespace Supervision.Listeners
 #Region "Unsubscribe"
 
         Public Overloads Function Disconnect() As Boolean Implements IListener.Disconnect
-            UnSubscribe()
-
+            ' The event subscription is stopped first: UnSubscribe resets its id.
             EventStopSubscribe()
+
+            UnSubscribe()
+            Return Not m_bIsConnected
         End Function
 
 
@@ -378,6 +381,8 @@ Namespace Supervision.Listeners
         End Sub
 
         Public Sub OnSoapEventLinkDown() Handles m_soapEvent.OnSoapEventLinkDown
+            ' The end of a channel that EventStopSubscribe stops is no link down.
+            If m_EvtStopRequested Then Exit Sub
             ' Create a thread to wait for an event to be set
             m_LinkDownTask = New TaskInfo
             m_LinkDownTask.service = Me
@@ -407,7 +412,7 @@ Namespace Supervision.Listeners
                         tiNew.service = ti.service
                         tiNew.Handle = System.Threading.ThreadPool.RegisterWaitForSingleObject( _
                                                 ti.service.m_MonitoringStopTriggerEvt, _
-                                                AddressOf WaitProc, ti, 30000, True)
+                                                AddressOf WaitProc, tiNew, 30000, True)
                     End If
 
                     If Not (ti.service.m_soapEvent Is Nothing) Then

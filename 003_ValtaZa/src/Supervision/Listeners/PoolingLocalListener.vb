@@ -184,6 +184,7 @@ Public Class PoolingLocalListener
                     If Not responseSupervision Is Nothing AndAlso Not responseSupervision Is Nothing AndAlso Not responseSupervision.status Is Nothing Then
                         ' Any status, including an error code, counts as disconnected and releases
                         ' a waiting Disconnect.
+                        m_bIsConnected = False
                         m_EventDisconnected.Set()
                         m_EventDisconnect.Reset()
                         RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
@@ -201,6 +202,7 @@ Public Class PoolingLocalListener
             Log_const.MyGLog.Add(Assembly.ValtaZaServer, Severity.CRITIC, Category.RUNTIME, ex.ToString)
             ' A failed call is still reported as out of service, so a waiting Disconnect is
             ' released.
+            m_bIsConnected = False
             m_EventDisconnected.Set()
             m_EventDisconnect.Reset()
             RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))

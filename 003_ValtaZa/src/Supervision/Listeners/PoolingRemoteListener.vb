@@ -237,16 +237,19 @@ Public Class PoolingRemoteListener
                 m_EventDisconnected.Set()
                 m_EventDisconnect.Reset()
             End If
+            m_bIsConnected = False
 
             RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
 
         Catch ex As WebException
             m_SessionID = CStr(0)
+            m_bIsConnected = False
             m_EventDisconnected.Set()
             m_EventDisconnect.Reset()
             RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
         Catch ex As Exception
             m_SessionID = CStr(0)
+            m_bIsConnected = False
             m_EventDisconnected.Set()
             m_EventDisconnect.Reset()
             Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Critical, [Category].Unknown, ex.ToString)
