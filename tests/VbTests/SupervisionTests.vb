@@ -385,6 +385,24 @@ Public Class SupervisionTests
         Assert.Equal(ConnectionStatus.OutOfService, site.ConnectionStatus)
     End Sub
 
+    ' The polling listener of a remote site whose PBX refuses to supervise it (its line is unknown
+    ' there) tries again until Disconnect, which the PBX answers "unknown session".
+    <Fact>
+    Public Sub ARemoteListenerRefusedSupervisionIsDisconnected()
+        Dim unused As Object = Remote
+        Dim listener As New PoolingRemoteListener(NewSite(CentralServicesData("refused", Function(t) t.Replace("User_mainNumber=""200""", "User_mainNumber=""299""")), 1))
+        Try
+            Dim connecting As Task(Of Boolean) = Task.Run(Function() listener.Connect())
+            Assert.False(connecting.Wait(1500))
+            Dim disconnecting As Task(Of Boolean) = Task.Run(Function() listener.Disconnect())
+            Assert.True(disconnecting.Wait(5000) AndAlso disconnecting.Result)
+            Assert.True(connecting.Wait(5000))
+            Assert.False(connecting.Result)
+        Finally
+            listener.Dispose()
+        End Try
+    End Sub
+
     ' A listener connects again after a disconnect.
     <Theory>
     <InlineData("PoolingLocal")>

@@ -229,9 +229,15 @@ Public Class PoolingRemoteListener
                     If (logoutResult.code <> 0) Then
                         Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect from App response error: Code " + logoutResult.code.ToString + " - Label " + logoutResult.label + " - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
                     End If
+                Else
+                    Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect response error: Code " + supervisionResult.status.code.ToString + " - Label " + supervisionResult.status.label + " - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
+
+                    m_SessionID = CStr(0)
+                    m_EventDisconnected.Set()
+                    m_EventDisconnect.Reset()
                 End If
             Else
-                Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect response error: Code " + supervisionResult.status.code.ToString + " - Label " + supervisionResult.status.label + " - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
+                Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect empty result status - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
 
                 m_SessionID = CStr(0)
                 m_EventDisconnected.Set()
