@@ -226,6 +226,7 @@ Public Class SupervisionTests
         Dim session As Session = SupervisingSession(TestPbx.CentralServicesData, alice)
         MonitoringTests.Monitored(alice)
         Dim dave As ExtensionItem = RemoteLine("dave", "4444")
+        Remote.Pbx.UserByNumber("201").StaticState.doNotDisturbActivated = True
         Try
             Dim supervision As SupervisionManager = session.Supervision
             Assert.True(supervision.Connect())
@@ -262,6 +263,8 @@ Public Class SupervisionTests
 
             ForwardTo(dave, "201")
             AssertState(remoteSite, "200", St.Idle, Fwd.Immediate, "201")
+            ' 201, which the central services data lacks, has its state from the first data too.
+            AssertState(remoteSite, "201", St.Idle, Fwd.DoNotDisturb, "")
             SetCall(Remote.Pbx, "201", "200", False)
             AssertState(remoteSite, "200", St.Alerted Or St.Internal Or St.Incoming, Fwd.Immediate, "201")
             dave.DND = True
@@ -291,20 +294,23 @@ Public Class SupervisionTests
     End Sub
 
     ' Connect(True) takes the local node only. Its event listener subscribes on the event channel
-    ' of the session's line: it has the devices' states from the snapshot at once, but is in
-    ' service only while that line is monitored.
+    ' of the session's line: it has the devices' states from the snapshot at once (also of 102,
+    ' which the central services data lacks), but is in service only while that line is monitored.
     <Fact>
     Public Sub ConnectLocalOnlyIsInServiceWhileTheLineIsMonitored()
         Dim alice As ExtensionItem = Nothing
-        Dim session As Session = SupervisingSession(TestPbx.CentralServicesData, alice)
+        Dim data As String = CentralServicesData("no102", Function(t) t.Replace("<user User_name=""Reception"" User_firstName="""" User_mainNumber=""102"" />", ""))
+        Dim session As Session = SupervisingSession(data, alice)
         Dim bob As ExtensionItem = TestPbx.Line("bob", "2222")
         ForwardTo(bob, "100")
+        TestPbx.Server.Pbx.UserByNumber("102").StaticState.doNotDisturbActivated = True
         Try
             Dim supervision As SupervisionManager = session.Supervision
             Assert.True(supervision.Connect(True))
             Assert.Equal(1, supervision.PbxList.Count)
             Dim local As Site = supervision.PbxList.GetSiteFromGuid(LocalGuid)
             AssertState(local, "101", St.Idle, Fwd.Immediate, "100")
+            AssertState(local, "102", St.Idle, Fwd.DoNotDisturb, "")
             Assert.Equal(ConnectionStatus.OutOfService, local.ConnectionStatus)
             MonitoringTests.Monitored(alice)
             Assert.True(TestPbx.WaitFor(Function() local.ConnectionStatus = ConnectionStatus.InService))
@@ -322,7 +328,7 @@ Public Class SupervisionTests
             Assert.Equal(ConnectionStatus.OutOfService, local.ConnectionStatus)
         Finally
             alice.MonitorStop()
-            Reset(TestPbx.Server.Pbx, "101")
+            Reset(TestPbx.Server.Pbx, "101", "102")
         End Try
     End Sub
 
@@ -442,13 +448,14 @@ Public Class SupervisionTests
                             DeviceChange("102", Sv.AlcDeviceStatus.DELETED), DeviceChange("104", Sv.AlcDeviceStatus.DELETED),
                             DeviceChange("105", Sv.AlcDeviceStatus.MODIFIED)})
         Dim dnd As New Sv.AlcStaticStateEx()
+        dnd.doNotDisturbActivated = True
         dnd.doNotDisturbActivatedSpecified = True
         Dim unknown As Sv.Supervision = LineState(Nothing, dnd)
         unknown.number = "106"
         listener.OnSupervisions({unknown})
         Assert.Equal({"modified 101", "added 103", "deleted 102", "added 105", "modified 105", "added 106"}, events)
         Assert.Equal({"100 Martin Alice", "101 Durand Bob", "103  ", "105  ", "106  "}, Devices(site))
-        Assert.Equal(Fwd.None, DeviceOf(site, "106").ForwardState)
+        Assert.Equal(Fwd.DoNotDisturb, DeviceOf(site, "106").ForwardState)
     End Sub
 
     <Fact>

@@ -166,9 +166,11 @@ Namespace Supervision.Listeners
                                         Next
 
                                         If Not b_found Then
-                                            ' The new device gets empty strings and is not passed
-                                            ' this supervision item.
-                                            m_site.Devices.AddDevice(New Device("", "", supervisionItem.number, m_site))
+                                            ' The new device gets empty strings and then this
+                                            ' supervision item.
+                                            dev = New Device("", "", supervisionItem.number, m_site)
+                                            m_site.Devices.AddDevice(dev)
+                                            dev.UpdateDevice(supervisionItem)
                                         End If
 
                                     Next
@@ -249,8 +251,8 @@ Namespace Supervision.Listeners
                     If supervisionItem IsNot Nothing Then
                         Dim b_found As Boolean = False
                         For Each dev As Device In m_site.Devices
-                            ' Same number-only matching as Snapshot. Unknown numbers are added
-                            ' without applying the item.
+                            ' Same number-only matching as Snapshot. Unknown numbers are added,
+                            ' then given the item.
                             If dev.Number.Equals(supervisionItem.number) Then
                                 dev.UpdateDevice(supervisionItem)
                                 b_found = True
@@ -259,7 +261,9 @@ Namespace Supervision.Listeners
                         Next
 
                         If Not b_found Then
-                            m_site.Devices.AddDevice(New Device("", "", supervisionItem.number, m_site))
+                            Dim dev As New Device("", "", supervisionItem.number, m_site)
+                            m_site.Devices.AddDevice(dev)
+                            dev.UpdateDevice(supervisionItem)
                         End If
 
 

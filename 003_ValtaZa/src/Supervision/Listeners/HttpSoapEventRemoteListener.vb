@@ -297,7 +297,9 @@ Namespace Supervision.Listeners
                                         End If
                                     Next
                                     If Not bFound Then
-                                        m_site.Devices.AddDevice(New Device("", "", snpstpbx.number, m_site))
+                                        dev = New Device("", "", snpstpbx.number, m_site)
+                                        m_site.Devices.AddDevice(dev)
+                                        dev.UpdateDevice(snpstpbx)
                                     End If
                                 Next
                             End If
@@ -466,7 +468,9 @@ Namespace Supervision.Listeners
                             End If
                         Next
                         If Not bFound Then
-                            m_site.Devices.AddDevice(New Device("", "", updSupervision.number, m_site))
+                            dev = New Device("", "", updSupervision.number, m_site)
+                            m_site.Devices.AddDevice(dev)
+                            dev.UpdateDevice(updSupervision)
                         End If
                     End If
                 Next

@@ -279,7 +279,7 @@ Public Class PoolingLocalListener
                                         End If
 
                                         ' Supervision entries update matching devices by number.
-                                        ' An unknown number gets a new device, which is not given
+                                        ' An unknown number gets a new device, which is then given
                                         ' this entry.
                                         If Not responseSynchronize.supervisions Is Nothing Then
                                             For Each s As SupervisionService.Supervision In responseSynchronize.supervisions
@@ -295,7 +295,9 @@ Public Class PoolingLocalListener
                                                 ' If the device is not in the swithcboard model
                                                 ' then a new device is created and added in the site
                                                 If deviceFound = False Then
-                                                    m_site.Devices.AddDevice(New Device("", "", s.number, m_site))
+                                                    d = New Device("", "", s.number, m_site)
+                                                    m_site.Devices.AddDevice(d)
+                                                    d.UpdateDevice(s)
                                                 End If
                                             Next
                                         End If

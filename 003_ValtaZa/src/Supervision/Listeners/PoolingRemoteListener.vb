@@ -319,7 +319,9 @@ Public Class PoolingRemoteListener
                                         End If
                                     Next
                                     If Not foundDevice Then
-                                        m_site.Devices.AddDevice(New Device("", "", supervisionDev.number, m_site))
+                                        Dim newDevice As New Device("", "", supervisionDev.number, m_site)
+                                        m_site.Devices.AddDevice(newDevice)
+                                        newDevice.UpdateDevice(supervisionDev)
                                     End If
                                 Next
                             End If
