@@ -85,6 +85,7 @@ Namespace Supervision.Listeners
 
             Snapshot()
             MyGLog.Add(MeAssembly.sv_dial, Severity.sv_debug, Category.debug, "Snapshot done for Local Site " + Me.m_site.GUID)
+            Return m_bIsConnected
         End Function
 
         Public Overrides Sub Subscribe()
@@ -196,6 +197,7 @@ Namespace Supervision.Listeners
 
         Public Function Disconnect() As Boolean Implements IListener.Disconnect
             UnSubscribe()
+            Return Not m_bIsConnected
         End Function
 
         Public Overrides Sub UnSubscribe()
