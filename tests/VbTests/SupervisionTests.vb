@@ -226,6 +226,7 @@ Public Class SupervisionTests
         Dim session As Session = SupervisingSession(TestPbx.CentralServicesData, alice)
         MonitoringTests.Monitored(alice)
         Dim dave As ExtensionItem = RemoteLine("dave", "4444")
+        Remote.Pbx.UserByNumber("201").StaticState.doNotDisturbActivated = True
         Try
             Dim supervision As SupervisionManager = session.Supervision
             Assert.True(supervision.Connect())
@@ -263,6 +264,8 @@ Public Class SupervisionTests
 
             ForwardTo(dave, "201")
             AssertState(remoteSite, "200", St.Idle, Fwd.Immediate, "201")
+            ' 201, which the central services data lacks, has its state from the first data too.
+            AssertState(remoteSite, "201", St.Idle, Fwd.DoNotDisturb, "")
             SetCall(Remote.Pbx, "201", "200", False)
             AssertState(remoteSite, "200", St.Alerted Or St.Internal Or St.Incoming, Fwd.Immediate, "201")
             dave.DND = True
@@ -292,20 +295,23 @@ Public Class SupervisionTests
     End Sub
 
     ' Connect(True) takes the local node only. Its event listener subscribes on the event channel
-    ' of the session's line: it has the devices' states from the snapshot at once, but is in
-    ' service only while that line is monitored.
+    ' of the session's line: it has the devices' states from the snapshot at once (also of 102,
+    ' which the central services data lacks), but is in service only while that line is monitored.
     <Fact>
     Public Sub ConnectLocalOnlyIsInServiceWhileTheLineIsMonitored()
         Dim alice As ExtensionItem = Nothing
-        Dim session As Session = SupervisingSession(TestPbx.CentralServicesData, alice)
+        Dim data As String = CentralServicesData("no102", Function(t) t.Replace("<user User_name=""Reception"" User_firstName="""" User_mainNumber=""102"" />", ""))
+        Dim session As Session = SupervisingSession(data, alice)
         Dim bob As ExtensionItem = TestPbx.Line("bob", "2222")
         ForwardTo(bob, "100")
+        TestPbx.Server.Pbx.UserByNumber("102").StaticState.doNotDisturbActivated = True
         Try
             Dim supervision As SupervisionManager = session.Supervision
             Assert.True(supervision.Connect(True))
             Assert.Equal(1, supervision.PbxList.Count)
             Dim local As Site = supervision.PbxList.GetSiteFromGuid(LocalGuid)
             AssertState(local, "101", St.Idle, Fwd.Immediate, "100")
+            AssertState(local, "102", St.Idle, Fwd.DoNotDisturb, "")
             Assert.Equal(ConnectionStatus.OutOfService, local.ConnectionStatus)
             MonitoringTests.Monitored(alice)
             Assert.True(TestPbx.WaitFor(Function() local.ConnectionStatus = ConnectionStatus.InService))
@@ -323,7 +329,7 @@ Public Class SupervisionTests
             Assert.Equal(ConnectionStatus.OutOfService, local.ConnectionStatus)
         Finally
             alice.MonitorStop()
-            Reset(TestPbx.Server.Pbx, "101")
+            Reset(TestPbx.Server.Pbx, "101", "102")
         End Try
     End Sub
 
@@ -399,6 +405,50 @@ Public Class SupervisionTests
         End Try
     End Sub
 
+    ' The polling listener of a remote site whose PBX refuses to supervise it (its line is unknown
+    ' there) tries again until Disconnect, which the PBX answers "unknown session".
+    <Fact>
+    Public Sub ARemoteListenerRefusedSupervisionIsDisconnected()
+        Dim unused As Object = Remote
+        Dim listener As New PoolingRemoteListener(NewSite(CentralServicesData("refused", Function(t) t.Replace("User_mainNumber=""200""", "User_mainNumber=""299""")), 1))
+        Try
+            Dim connecting As Task(Of Boolean) = Task.Run(Function() listener.Connect())
+            Assert.False(connecting.Wait(1500))
+            Dim disconnecting As Task(Of Boolean) = Task.Run(Function() listener.Disconnect())
+            Assert.True(disconnecting.Wait(5000) AndAlso disconnecting.Result)
+            Assert.True(connecting.Wait(5000))
+            Assert.False(connecting.Result)
+        Finally
+            listener.Dispose()
+        End Try
+    End Sub
+
+    ' A listener connects again after a disconnect.
+    <Theory>
+    <InlineData("PoolingLocal")>
+    <InlineData("PoolingRemote")>
+    <InlineData("HttpSoapEventRemote")>
+    Public Sub AListenerConnectsAgainAfterADisconnect(ByVal kind As String)
+        Dim unused As Object = Remote
+        Dim alice As ExtensionItem = Nothing
+        Dim site As Site = NewSite(TestPbx.CentralServicesData, If(kind = "PoolingLocal", 0, 1))
+        site.Supervision.Session = SupervisingSession(TestPbx.CentralServicesData, alice)
+        Dim listener As IListener = If(kind = "PoolingLocal", New PoolingLocalListener(site),
+                                    If(kind = "PoolingRemote", CType(New PoolingRemoteListener(site), IListener), New HttpSoapEventRemoteListener(site)))
+        Dim inService As Boolean = False
+        AddHandler listener.ConnectionStatusChangeEventHandler, Sub(sender As Object, e As ConnectionStatusEventArgs) inService = (e.ConnectionStatus = ConnectionStatus.InService)
+        Try
+            For i As Integer = 1 To 2
+                Task.Run(Function() listener.Connect())
+                Assert.True(TestPbx.WaitFor(Function() inService), "Connect " & i)
+                listener.Disconnect()
+                Assert.False(inService)
+            Next
+        Finally
+            listener.Dispose()
+        End Try
+    End Sub
+
     ' The PBX's device list changes (e_Devices) and the supervision of a number the site lacks.
     <Fact>
     Public Sub DeviceChangesAddRemoveAndModifyTheSiteDevices()
@@ -419,7 +469,7 @@ Public Class SupervisionTests
         listener.OnSupervisions({unknown})
         Assert.Equal({"modified 101", "added 103", "deleted 102", "added 105", "modified 105", "added 106"}, events)
         Assert.Equal({"100 Martin Alice", "101 Durand Bob", "103  ", "105  ", "106  "}, Devices(site))
-        Assert.Equal(Fwd.None, DeviceOf(site, "106").ForwardState)
+        Assert.Equal(Fwd.DoNotDisturb, DeviceOf(site, "106").ForwardState)
     End Sub
 
     <Fact>

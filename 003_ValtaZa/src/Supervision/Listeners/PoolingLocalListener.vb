@@ -184,6 +184,7 @@ Public Class PoolingLocalListener
                     If Not responseSupervision Is Nothing AndAlso Not responseSupervision Is Nothing AndAlso Not responseSupervision.status Is Nothing Then
                         ' Any status, including an error code, counts as disconnected and releases
                         ' a waiting Disconnect.
+                        m_bIsConnected = False
                         m_EventDisconnected.Set()
                         m_EventDisconnect.Reset()
                         RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
@@ -201,6 +202,7 @@ Public Class PoolingLocalListener
             Log_const.MyGLog.Add(Assembly.ValtaZaServer, Severity.CRITIC, Category.RUNTIME, ex.ToString)
             ' A failed call is still reported as out of service, so a waiting Disconnect is
             ' released.
+            m_bIsConnected = False
             m_EventDisconnected.Set()
             m_EventDisconnect.Reset()
             RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
@@ -277,7 +279,7 @@ Public Class PoolingLocalListener
                                         End If
 
                                         ' Supervision entries update matching devices by number.
-                                        ' An unknown number gets a new device, which is not given
+                                        ' An unknown number gets a new device, which is then given
                                         ' this entry.
                                         If Not responseSynchronize.supervisions Is Nothing Then
                                             For Each s As SupervisionService.Supervision In responseSynchronize.supervisions
@@ -293,7 +295,9 @@ Public Class PoolingLocalListener
                                                 ' If the device is not in the swithcboard model
                                                 ' then a new device is created and added in the site
                                                 If deviceFound = False Then
-                                                    m_site.Devices.AddDevice(New Device("", "", s.number, m_site))
+                                                    d = New Device("", "", s.number, m_site)
+                                                    m_site.Devices.AddDevice(d)
+                                                    d.UpdateDevice(s)
                                                 End If
                                             Next
                                         End If

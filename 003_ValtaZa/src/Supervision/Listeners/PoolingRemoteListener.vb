@@ -229,24 +229,33 @@ Public Class PoolingRemoteListener
                     If (logoutResult.code <> 0) Then
                         Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect from App response error: Code " + logoutResult.code.ToString + " - Label " + logoutResult.label + " - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
                     End If
+                Else
+                    Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect response error: Code " + supervisionResult.status.code.ToString + " - Label " + supervisionResult.status.label + " - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
+
+                    m_SessionID = CStr(0)
+                    m_EventDisconnected.Set()
+                    m_EventDisconnect.Reset()
                 End If
             Else
-                Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect response error: Code " + supervisionResult.status.code.ToString + " - Label " + supervisionResult.status.label + " - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
+                Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, [Category].Exceptions, "Supervision Listener Disconnect empty result status - Site Name:" + m_site.Name + "/ IP:" + m_site.IPAddress)
 
                 m_SessionID = CStr(0)
                 m_EventDisconnected.Set()
                 m_EventDisconnect.Reset()
             End If
+            m_bIsConnected = False
 
             RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
 
         Catch ex As WebException
             m_SessionID = CStr(0)
+            m_bIsConnected = False
             m_EventDisconnected.Set()
             m_EventDisconnect.Reset()
             RaiseEvent ConnectionStatusChangeEventHandler(Me, New ConnectionStatusEventArgs(ConnectionStatus.OutOfService))
         Catch ex As Exception
             m_SessionID = CStr(0)
+            m_bIsConnected = False
             m_EventDisconnected.Set()
             m_EventDisconnect.Reset()
             Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Critical, [Category].Unknown, ex.ToString)
@@ -310,7 +319,9 @@ Public Class PoolingRemoteListener
                                         End If
                                     Next
                                     If Not foundDevice Then
-                                        m_site.Devices.AddDevice(New Device("", "", supervisionDev.number, m_site))
+                                        Dim newDevice As New Device("", "", supervisionDev.number, m_site)
+                                        m_site.Devices.AddDevice(newDevice)
+                                        newDevice.UpdateDevice(supervisionDev)
                                     End If
                                 Next
                             End If
