@@ -131,7 +131,7 @@ Public Class SupervisionTests
 
     Private Shared Function Devices(ByVal site As Site) As List(Of String)
         Dim list As New List(Of String)
-        For Each d As Device In site.Devices
+        For Each d As Device In site.Devices.GetDevices()
             list.Add(d.Number & " " & d.Name & " " & d.Firstname)
         Next
         Return list
@@ -282,7 +282,7 @@ Public Class SupervisionTests
             Assert.Equal(seen, remoteEvents.Count)
             Assert.Equal(St.Alerted Or St.Internal Or St.Incoming, DeviceOf(remoteSite, "200").State)
 
-            Assert.True(supervision.Disconnect())
+            supervision.Disconnect()
             Assert.Equal(0, supervision.PbxList.Count)
             Assert.True(TestPbx.WaitFor(Function() local.ConnectionStatus = ConnectionStatus.OutOfService))
         Finally

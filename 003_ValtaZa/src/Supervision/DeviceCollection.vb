@@ -123,7 +123,7 @@ Namespace Supervision
         End Sub
 
         Public Function GetDevices() As Device()
-            Dim devices(Me.m_Device.Count) As Device
+            Dim devices(Me.m_Device.Count - 1) As Device
             m_Device.CopyTo(devices, 0)
             Return devices
         End Function

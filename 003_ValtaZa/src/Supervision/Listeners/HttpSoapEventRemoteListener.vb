@@ -131,7 +131,7 @@ Namespace Supervision.Listeners
                     appLogin.lineNumber = "100"
 
                     If m_site IsNot Nothing AndAlso m_site.Devices IsNot Nothing Then
-                        If m_site.Devices.GetDevices()(0) IsNot Nothing Then
+                        If m_site.Devices.Count > 0 Then
                             appLogin.lineNumber = m_site.Devices.GetDevices()(0).Number
                         Else
                             m_site.UpdateDeviceList()

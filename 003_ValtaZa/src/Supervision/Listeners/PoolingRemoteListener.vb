@@ -118,7 +118,7 @@ Public Class PoolingRemoteListener
 
             myLoginFromApp.lineNumber = "100"
             If (m_site IsNot Nothing) AndAlso (m_site.Devices IsNot Nothing) Then
-                If (m_site.Devices.GetDevices()(0) IsNot Nothing) Then
+                If (m_site.Devices.Count > 0) Then
                     myLoginFromApp.lineNumber = m_site.Devices.GetDevices()(0).Number
                 Else
                     m_site.UpdateDeviceList()
