@@ -175,10 +175,8 @@ Partial Public Class MessagingHandler
         Return list.GetRange(pIndex, Math.Min(pNbItems, list.Count - pIndex)).ToArray()
     End Function
 
-    ' A list with a missing id is refused.
     Public Sub deleteMessages(ByVal pSvcSessionId As String, ByVal pMessageIdList() As String)
         Dim user As User = Mail(pSvcSessionId).Session.User
-        If Array.IndexOf(pMessageIdList, Nothing) >= 0 Then Throw New ArgumentException("Missing message id")
         If user.Messages.RemoveAll(Function(m) Array.IndexOf(pMessageIdList, m.msgId) >= 0) > 0 Then MailChanged(user)
     End Sub
 

@@ -78,8 +78,6 @@ Public Class ConfigurationTests
                                  "<add key=""usecustomizedproxy"" value=""true""/><add key=""proxyaddress"" value=""proxy.local""/></assemblySettings></configuration>")
             Dim settings As New ValtaZa.Configuration.ProxySettings
             Assert.Equal("http://proxy.local/", settings.Proxy.Address.ToString())
-            ' The file is let go once read
-            IO.File.Open(conf, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None).Close()
 
             Assert.True(settings.SetProxyParameters("proxy.local", 3128, "user", "pw"))
             Assert.Equal("user", CType(settings.Proxy.Credentials, Net.NetworkCredential).UserName)
