@@ -132,6 +132,7 @@ Public Class CallTests
         InState(l(2), States.CallStateAlerting).Answer()
         Assert.True(TestPbx.WaitFor(Function() first.State = States.CallStateConsultationConnected))
         ' A list giving the consultation before the call it consults leaves that call as it is
+        Threading.Thread.Sleep(300)
         Dim capabilities As Integer = first.Capabilities
         Send("alice", "e_callState", List(Entry(consultation.CallID, "102", CallState.active), Entry(first.CallID, "101", CallState.held)))
         Threading.Thread.Sleep(300)
