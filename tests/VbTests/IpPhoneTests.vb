@@ -338,7 +338,7 @@ Public Class IpPhoneTests
         MonitoringTests.Monitored(bob)
         Dim handset As audibitlib.HandSet = ip.IPAPI.MyHandset
         Assert.NotNull(bob.CallItems.MakeCall("103"))
-        Assert.True(TestPbx.WaitFor(Function() ip.CallItems.Count = 1 AndAlso ip.CallItems(ip.CallItems.CurrentCallEntryID).State = CallItem.aocCallStates.CallStateAlerting))
+        Assert.True(TestPbx.WaitFor(Function() ip.CallItems.Count = 1 AndAlso ip.CallItems.CurrentCallEntryID IsNot Nothing AndAlso ip.CallItems(ip.CallItems.CurrentCallEntryID).State = CallItem.aocCallStates.CallStateAlerting))
 
         handset.PressHookSwitch(True)
         Assert.True(ip.IPAPI.m_bHooKbyHandset)
