@@ -116,12 +116,6 @@ Friend Class Location
         End Get
     End Property
 
-    Friend ReadOnly Property OutsideAccess() As String
-        Get
-            Return m_outsideAccess
-        End Get
-    End Property
-
     Public ReadOnly Property LocalAccessCode() As String Implements ITLocationInfo.LocalAccessCode
         Get
             Return m_outsideAccess

@@ -23,7 +23,7 @@ Public Class ExtensionItemClass
     ' The settings are those of the current location; without one they throw a COMException
     Public ReadOnly Property TelephonyOutsideAccess() As String Implements ExtensionItem.TelephonyOutsideAccess
         Get
-            Return DialingRules.CurrentLocation().OutsideAccess
+            Return DialingRules.CurrentLocation().LocalAccessCode
         End Get
     End Property
 
