@@ -506,6 +506,9 @@ Public Class SupervisionTests
         outOfService.outOfServicePhysic = True
         d.UpdateDevice(LineState(Nothing, outOfService))
         Assert.Equal(St.OutOfService, d.State)
+        outOfService.outOfServicePhysic = False
+        d.UpdateDevice(LineState(CallOf(Sv.CallState.active), outOfService))
+        Assert.Equal(St.Busy Or St.Internal Or St.Outgoing, d.State)
         d.UpdateDevice(LineState(Nothing, Nothing))
         Assert.Equal(St.Idle, d.State)
     End Sub

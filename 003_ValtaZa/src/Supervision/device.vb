@@ -262,7 +262,10 @@ Public Class Device
         StateNew = StateNew And Not DeviceStates.Held
         If Not (supervision.staticState Is Nothing) Then
             ' Either out-of-service flag, present and set, replaces Idle, Busy and Alerted with
-            ' OutOfService.
+            ' OutOfService. A flag present clears an OutOfService left from an earlier update first.
+            If supervision.staticState.outOfServiceLogicSpecified OrElse supervision.staticState.outOfServicePhysicSpecified Then
+                StateNew = StateNew And Not DeviceStates.OutOfService
+            End If
             If supervision.staticState.outOfServiceLogicSpecified AndAlso supervision.staticState.outOfServiceLogic Then
                 StateNew = StateNew Or DeviceStates.OutOfService
                 StateNew = StateNew And Not DeviceStates.Idle
