@@ -464,12 +464,11 @@ Imports ValtaZa.Configuration
             ' The stop request is sent over m_AppService, not over the event channel. When the ID
             ' is already -1, no request is sent and only the local cleanup in Finally runs.
             If (m_soapEvent IsNot Nothing) And (m_EventSubscribeID <> -1) Then
-                Dim Ret As AppService.AlcStatus
                 Dim lInvoke As New AppService.StopSubscribeInvoke
 
                 lInvoke.applicationId = "OXOWebServices"
                 lInvoke.subscribeId = m_EventSubscribeID
-                Ret = m_AppService.stopSubscribeApp(lInvoke)
+                m_AppService.stopSubscribeApp(lInvoke)
             End If
 
         Catch ex As Exception
@@ -822,7 +821,7 @@ Imports ValtaZa.Configuration
 
             If Not m_PhoneService Is Nothing Then
                 m_bIsPhoneServiceLogged = False
-                Dim unSubStatus As PhoneService.AlcStatus = m_PhoneService.unsubscribe(m_SessionID)
+                m_PhoneService.unsubscribe(m_SessionID)
                 m_PhoneService.logout(SessionID)
                 ' real cleaning done is done in unsubscribe done Event.
                 PhoneUnSubscription()
@@ -919,8 +918,7 @@ Imports ValtaZa.Configuration
             If m_PhoneService IsNot Nothing AndAlso (m_SessionID IsNot Nothing) Then
                 If (m_EventSubscribeID <> -1) And (m_SessionID.Length <> 0) _
                 And m_PhoneEventSubscriptionDone Then
-                    Dim UnSubStatus As PhoneService.AlcStatus = _
-                                m_PhoneService.unsubscribe(m_SessionID)
+                    m_PhoneService.unsubscribe(m_SessionID)
                     m_PhoneEventSubscriptionDone = False
                     RaiseEvent PhoneEventUnSubscribed()
                 End If
@@ -2437,8 +2435,7 @@ Imports ValtaZa.Configuration
                 If (m_EventSubscribeID <> -1) And (m_VMSessionID.Length <> 0) And _
                           m_MessagingEventSubscriptionDone Then
 
-                    Dim UnSubStatus As MessagingService.AlcStatus = _
-                         m_MessagingService.unsubscribe(m_VMSessionID)
+                    m_MessagingService.unsubscribe(m_VMSessionID)
 
                     m_MessagingEventSubscriptionDone = False
                 End If
