@@ -1027,12 +1027,12 @@ Imports ValtaZa.Configuration
     ''' inside it and do not surface here.
     ''' </summary>
     Public Shared Sub WaitProc(ByVal task As Object, ByVal timedOut As Boolean)
-        Dim doNotDisturbExpire As TaskInfo = CType(task, TaskInfo)
-        If Not (doNotDisturbExpire Is Nothing) AndAlso Not (doNotDisturbExpire.service Is Nothing) Then
-            doNotDisturbExpire.service.EventStartSubscribe()
+        Dim linkDownTask As TaskInfo = CType(task, TaskInfo)
+        If Not (linkDownTask Is Nothing) AndAlso Not (linkDownTask.service Is Nothing) Then
+            linkDownTask.service.EventStartSubscribe()
 
             ' Unregister with Nothing releases the registration without signalling any handle.
-            doNotDisturbExpire.Handle.Unregister(Nothing)
+            linkDownTask.Handle.Unregister(Nothing)
         End If
     End Sub
 #End Region
