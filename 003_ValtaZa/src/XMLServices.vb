@@ -2385,7 +2385,7 @@ Imports ValtaZa.Configuration
     ''' <summary>
     ''' The parameter is only handed on to the retry; the ID actually sent is m_EventSubscribeID.
     ''' </summary>
-    Private Sub MessagingSubscription(ByVal SubscribeID As String)
+    Private Sub MessagingSubscription(ByVal voiceMailSessionId As String)
 
         Dim Result As MessagingService.AlcStatus
         Dim param As New MessagingService.SubscribeInvoke
@@ -2410,7 +2410,7 @@ Imports ValtaZa.Configuration
                         Case 55
                             ' To Avoid this Session to be re-use
                             m_VMSessionID = ""
-                            MessagingSubscription(SubscribeID)
+                            MessagingSubscription(voiceMailSessionId)
                     End Select
                 End If
             End If
