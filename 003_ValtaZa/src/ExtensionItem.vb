@@ -1305,7 +1305,7 @@ Public Class ExtensionItem
                 If (CurCallItem.CallID = EvtcallChangedState.callRef) Then
                     Exit For
                     ' If no call Item is found, finds the only empty one
-                ElseIf (CurCallItem.CallID = -1 And (EvtcallChangedState.origin = 9 Or EvtcallChangedState.origin = 10)) Then
+                ElseIf (CurCallItem.CallID = -1 And (EvtcallChangedState.origin = OxoCallOrigin.origin_internal_outgoing Or EvtcallChangedState.origin = OxoCallOrigin.origin_external_outgoing)) Then
                     Log_const.MyGLog.Add(Assembly.valtaza, Severity.Information, Category.Comments, " ExtensionItem.OnCallChange => Associate to makecall")
                     CurCallItem.CallID = EvtcallChangedState.callRef
                     Exit For
@@ -1370,7 +1370,7 @@ Public Class ExtensionItem
             If (isFound = False) Then
                 ' A new item is created only when the event carries a number or name, is a
                 ' call-back, or has origin 5 or 6. Any other unmatched event is dropped.
-                If (Not (EvtcallChangedState.number.Length = 0) Or Not (EvtcallChangedState.name.Length = 0) Or EvtcallChangedState.cause = CallCause.callBack Or (EvtcallChangedState.origin = 5 Or EvtcallChangedState.origin = 6)) Then
+                If (Not (EvtcallChangedState.number.Length = 0) Or Not (EvtcallChangedState.name.Length = 0) Or EvtcallChangedState.cause = CallCause.callBack Or (EvtcallChangedState.origin = OxoCallOrigin.origin_internal_incoming Or EvtcallChangedState.origin = OxoCallOrigin.origin_external_incoming)) Then
                     Log_const.MyGLog.Add(Assembly.valtaza, Severity.Information, Category.Comments, " ExtensionItem.OnCallChange 2-CallItem.Add() CallID:" & EvtcallChangedState.callRef)
                     CurCallItem = CallItems.Add("")
                     CurCallItem.CallID = EvtcallChangedState.callRef
