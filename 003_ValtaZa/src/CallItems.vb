@@ -103,7 +103,6 @@ Imports AocCommon
             'this sub can be called directly from your code, or
             'used as a reference to an object from a collection
             'ie, Set itemX = something.Item("key")
-            Dim szSrc As String = String.Empty
             Item = Nothing
 
             If vntIndexKey.GetType Is GetType(String) Then

@@ -270,11 +270,7 @@ Public Class ExtensionItem
 
     'Return False if the translated number cannot be placed from the extension
     Private Function TranslateNumber(ByRef strToDial As String, ByRef DialableNumber As String, ByRef CanonicalNumber As String, ByVal iTranslateOption As Long) As Boolean
-        Dim strTmp As String
-
-        strTmp = strToDial
-
-        m_ToBeTranslateAddress.Number(ValtaZa.Address.lanralinAddressCallOrigin.OriginApi) = strTmp
+        m_ToBeTranslateAddress.Number(ValtaZa.Address.lanralinAddressCallOrigin.OriginApi) = strToDial
 
         If m_ToBeTranslateAddress.CanonicalNumber.Length <> 0 Then
             CanonicalNumber = m_ToBeTranslateAddress.CanonicalNumber
@@ -1669,7 +1665,6 @@ Public Class ExtensionItem
         Dim NewUncondForwardNumber As String = ""
         Dim NewTextForwardText As String = ""
         Dim NewOnDelayForwardNumber As String = ""
-        Dim CallforwardToVoiceMailBox As Boolean = False
         If (Not (m_Session Is Nothing)) Then
             TmpPhoneStaticState = m_Session.getStaticState()
 

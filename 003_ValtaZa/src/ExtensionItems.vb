@@ -171,10 +171,7 @@ Public Class ExtensionItems
         Get
             Item = Nothing
             Try
-                Dim cTestElement As ExtensionItem
-                cTestElement = mCol.Item(vntIndexKey)
-                Item = cTestElement
-                cTestElement = Nothing
+                Item = mCol.Item(vntIndexKey)
             Catch ex As ArgumentException
 			MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.aocErr, AocCommon.Category.AuditTrailErr, "ExtensionItems Item exception occur: " & ex.ToString)
             Catch ex As IndexOutOfRangeException
