@@ -1130,27 +1130,27 @@ Public Class ExtensionItem
                     ' shows a number or name and is not releasing; bare entries are left for later
                     ' events.
                     If EvtcallState.content.Length > CallItems.Count + UnknownNewDialTone Then
-                        Dim Flag As Boolean
+                        Dim isMatched As Boolean
                         'Case of call consultations, the callrefs are not zero. If the consultee hangs up,
                         'the onstaticstate event will miss it. We prevent this misfortune with the following loop
                         For i As Integer = 0 To EvtcallState.content.Length - 1
                             If EvtcallState.content(i) Is Nothing Then Continue For
-                            Flag = False
+                            isMatched = False
                             For Each CurCallItem In CallItems
                                 If CurCallItem.CallID = EvtcallState.content(i).callRef Then
-                                    Flag = True
+                                    isMatched = True
                                     Exit For
                                 Else
                                     'Second possibility for the event to be associated to an existing call
                                     If (CurCallItem.AssociatedConsultationCall Is Nothing) = False Then
                                         If CurCallItem.AssociatedConsultationCall.CallID = EvtcallState.content(i).callRef Then
-                                            Flag = True
+                                            isMatched = True
                                             Exit For
                                         End If
                                     End If
                                 End If
                             Next
-                            If Flag = False Then
+                            If isMatched = False Then
                                 If (EvtcallState.content(i).number.Length <> 0 Or EvtcallState.content(i).name.Length <> 0) AndAlso EvtcallState.content(i).state <> CallState.releasing Then
                                     Log_const.MyGLog.Add(Assembly.valtaza, Severity.Information, Category.Comments, "OnCallState 1-CallItem.Add() CallID: " & EvtcallState.content(i).callRef)
                                     CurCallItem = CallItems.Add("")
@@ -1554,14 +1554,14 @@ Public Class ExtensionItem
     ''' </summary>
     Private Sub m_Session_OnPhoneStaticState2(ByVal EvtStaticState2 As PhoneService.PhoneStaticStateEvent2) Handles m_Session.OnPhoneStaticState2
 
-        Dim Flag As Integer = aocExtensionStates.StateOutOfService
+        Dim newState As Integer = aocExtensionStates.StateOutOfService
         Log_const.MyGLog.Add(Assembly.valtaza, Severity.Information, Category.Comments, "ExtensionItem OnPhoneStaticState2 handler")
         If Not (EvtStaticState2 Is Nothing) AndAlso Not (EvtStaticState2.content Is Nothing) Then
             If EvtStaticState2.content.outOfServiceLogic = False And EvtStaticState2.content.outOfServicePhysic = False Then
-                Flag = aocExtensionStates.StateInService
+                newState = aocExtensionStates.StateInService
             End If
         End If
-        DoPropertyChangeEvent(aocExtensionProperties.PropConnectionState, Flag)
+        DoPropertyChangeEvent(aocExtensionProperties.PropConnectionState, newState)
     End Sub
 
     Private Sub m_Session_OnUnanswdCallNotif(ByVal EvtUnanswerCallNotif As PhoneService.UnansweredCallEvent) Handles m_Session.OnUnanswdCallNotif
@@ -1576,27 +1576,27 @@ Public Class ExtensionItem
     <DispId(39)> Public Function nomadLogin(ByRef HomeNumber As String) As Boolean
         Dim bReturn As Boolean = False
         Try
-            Dim objallocExtension As New NomadLogin
+            Dim objNomadLogin As New NomadLogin
             Dim oRes As AlcStatus
             If (m_Session.SessionID.Length = 0) Then
                 m_Session.Login()
             End If
             'Translate input string
             Dim newAddress As New Address
-            Dim tempString As String
+            Dim dialableHomeNumber As String
             ' HomeNumber is translated as Forward does, falling back to the raw string. Returns
             ' True only when the switch returns code 0; any error or exception gives False.
             newAddress.Number(ValtaZa.Address.lanralinAddressCallOrigin.OriginApi) = HomeNumber
             If newAddress.DialableNumber.Length <> 0 Then
-                tempString = newAddress.DialableNumber
+                dialableHomeNumber = newAddress.DialableNumber
             Else
-                tempString = HomeNumber
+                dialableHomeNumber = HomeNumber
             End If
-            objallocExtension.homeNumber = tempString
-            objallocExtension.mode = NomadMode.privatePhone
+            objNomadLogin.homeNumber = dialableHomeNumber
+            objNomadLogin.mode = NomadMode.privatePhone
 
             'Log the nomadic agent in
-            oRes = m_Session.nomadLogin(objallocExtension)
+            oRes = m_Session.nomadLogin(objNomadLogin)
             If Not oRes Is Nothing Then
                 If oRes.code = 0 Then
                     bReturn = True

@@ -155,12 +155,12 @@ Public Class ExtensionItems
     End Property
 
     Public Sub RemoveAll()
-        Dim event_n As ExtensionItem
+        Dim Ext As ExtensionItem
 
-        For Each event_n In mCol
+        For Each Ext In mCol
             mCol.Remove(1)
-            event_n.Terminate()
-            event_n = Nothing
+            Ext.Terminate()
+            Ext = Nothing
         Next
     End Sub
 
