@@ -155,12 +155,12 @@ Public Class ExtensionItems
     End Property
 
     Public Sub RemoveAll()
-        Dim event_n As ExtensionItem
+        Dim Ext As ExtensionItem
 
-        For Each event_n In mCol
+        For Each Ext In mCol
             mCol.Remove(1)
-            event_n.Terminate()
-            event_n = Nothing
+            Ext.Terminate()
+            Ext = Nothing
         Next
     End Sub
 
@@ -171,10 +171,7 @@ Public Class ExtensionItems
         Get
             Item = Nothing
             Try
-                Dim cTestElement As ExtensionItem
-                cTestElement = mCol.Item(vntIndexKey)
-                Item = cTestElement
-                cTestElement = Nothing
+                Item = mCol.Item(vntIndexKey)
             Catch ex As ArgumentException
 			MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.aocErr, AocCommon.Category.AuditTrailErr, "ExtensionItems Item exception occur: " & ex.ToString)
             Catch ex As IndexOutOfRangeException
