@@ -139,8 +139,7 @@ Public Class MailBoxItem
     <DispId(5)> _
     Public ReadOnly Property Type() As aocMessageType
         Get
-            Dim msgType As aocMessageType = CType(_MsgHeader.type, aocMessageType)
-            Return msgType
+            Return CType(_MsgHeader.type, aocMessageType)
         End Get
     End Property
 
@@ -422,7 +421,6 @@ Public Class MailBoxItem
     <DispId(25)> _
     Public Function ChangeReadStatus(ByVal newUnreadState As Boolean) As MessagingResult
         Dim status As MessagingService.AlcStatus = Nothing
-        Dim ret As MessagingResult
         Try
             If Not MsgHeader Is Nothing AndAlso Not MsgHeader.msgId Is Nothing Then
                 ' True marks the message as new (unread), and False marks it read.
@@ -438,8 +436,7 @@ Public Class MailBoxItem
         ' With no header or a failed call, status stays Nothing and the result is built from
         ' Nothing. The local header and ReadStatusChanged change only when MsgHeader is
         ' reassigned.
-        ret = New MessagingResult(status)
-        Return ret
+        Return New MessagingResult(status)
     End Function
 
 End Class

@@ -261,13 +261,10 @@ Public Class MailBoxItems
 
     <System.Runtime.InteropServices.DispId(3)> _
     Public Function ItemFromMsgId(ByVal msgId As String) As MailBoxItem
-        Dim mailItemFromMsgId As MailBoxItem = Nothing
-
         ' Linear scan with an exact, case-sensitive match and no space stripping, unlike Item.
         For Each mailItem As MailBoxItem In Me
             If mailItem IsNot Nothing AndAlso mailItem.MsgId.Equals(msgId) Then
-                mailItemFromMsgId = mailItem
-                Return mailItemFromMsgId
+                Return mailItem
             End If
         Next
         Return Nothing

@@ -267,8 +267,7 @@ Public Class MessagesManager
         End Try
 
         ' After an exception ret is still Nothing when it is passed here.
-        Dim _ReturnedResult As New MessagingResult(ret)
-        Return _ReturnedResult
+        Return New MessagingResult(ret)
     End Function
 
     <System.Runtime.InteropServices.DispId(8)> _
@@ -283,8 +282,7 @@ Public Class MessagesManager
             MyGLog.Add(Assembly.General, Severity.Exeption, Category.Internal, "notifyVoiceMail exception occur: " & ex.ToString)
         End Try
 
-        Dim _ReturnedResult As New MessagingResult(ret)
-        Return _ReturnedResult
+        Return New MessagingResult(ret)
     End Function
 
     Private Sub OnMailBoxState(ByVal EvtMailBoxState As ValtaZa.MessagingService.MailBoxStateEvent) Handles m_Session.OnMailBoxState
