@@ -25,22 +25,22 @@ Public Class RecordItem
     <ComVisible(False)> _
     Public ReadOnly Property DraftUrls() As String()
         Get
-            Dim DraftUrlsList As ValtaZa.MessagingService.IMGetResult = Nothing
+            Dim DraftResult As ValtaZa.MessagingService.IMGetResult = Nothing
             Try
                 ' Every read of this property makes a service call and updates State as a side
                 ' effect.
-                DraftUrlsList = m_Session.getDraftUrl()
+                DraftResult = m_Session.getDraftUrl()
 
-                State = CType(DraftUrlsList.state, MessagesManager.aocMessageItemState)
+                State = CType(DraftResult.state, MessagesManager.aocMessageItemState)
 
             Catch ex As Exception
                 MyGLog.Add(Assembly.Dial, Severity.Error, Category.telephony, "DraftUrl exception occur: " & ex.ToString)
             End Try
             ' When the call throws, the error is only logged and the caller gets Nothing.
-            If DraftUrlsList Is Nothing Then
+            If DraftResult Is Nothing Then
                 Return Nothing
             End If
-            Return DraftUrlsList.urls
+            Return DraftResult.urls
         End Get
     End Property
 
@@ -100,10 +100,10 @@ Public Class RecordItem
 
 
     Public Function Cancel() As MessagesManager.aocMessageItemState
-        Dim AppendResult As ValtaZa.MessagingService.IMResult = Nothing
+        Dim CancelResult As ValtaZa.MessagingService.IMResult = Nothing
         Try
-            AppendResult = m_Session.cancel
-            State = CType(AppendResult.state, MessagesManager.aocMessageItemState)
+            CancelResult = m_Session.cancel
+            State = CType(CancelResult.state, MessagesManager.aocMessageItemState)
         Catch ex As Exception
             MyGLog.Add(Assembly.Dial, Severity.Error, Category.telephony, "Cancel exception occur: " & ex.ToString)
         End Try
@@ -116,12 +116,12 @@ Public Class RecordItem
     Public Function Play(Optional ByRef Position As Integer = 0) As MessagesManager.aocMessageItemState
         MyGLog.Add(Assembly.Dial, Severity.Info, Category.trace, "Begin Function Play")
 
-        Dim PlayresultItems As ValtaZa.MessagingService.IMPlayResult = Nothing
+        Dim PlayResult As ValtaZa.MessagingService.IMPlayResult = Nothing
         Try
             If MsgHeader IsNot Nothing Then
-                PlayresultItems = m_Session.play("")
-                State = CType(PlayresultItems.state, MessagesManager.aocMessageItemState)
-                Position = PlayresultItems.position
+                PlayResult = m_Session.play("")
+                State = CType(PlayResult.state, MessagesManager.aocMessageItemState)
+                Position = PlayResult.position
             End If
 
         Catch ex As Exception
@@ -156,7 +156,7 @@ Public Class RecordItem
     End Function
 
     Public Function Send(ByRef pDestinations() As RecordDestination) As MessagesManager.aocMessageItemState
-        Dim IMSendResult As ValtaZa.MessagingService.IMSendResult = Nothing
+        Dim SendResult As ValtaZa.MessagingService.IMSendResult = Nothing
         ' pDestinations is read here, outside the Try, so it must not be Nothing. The array gets
         ' one slot more than the input. Non-null records are packed from index 0, and any slots
         ' left unused stay Nothing.
@@ -178,8 +178,8 @@ Public Class RecordItem
             Next
             ' The header field is sent directly. The constructor fills it, so the defaults from
             ' Initialize apply unless the caller replaced the header.
-            IMSendResult = m_Session.send(IMDestinations, _MsgHeader)
-            State = CType(IMSendResult.state, MessagesManager.aocMessageItemState)
+            SendResult = m_Session.send(IMDestinations, _MsgHeader)
+            State = CType(SendResult.state, MessagesManager.aocMessageItemState)
 
             'Unused results returned in send destination structure cases
             i = 0
@@ -193,10 +193,10 @@ Public Class RecordItem
                 End If
             Next
 
-            If IMSendResult.destinations IsNot Nothing Then 'can be null if all sends were OK
+            If SendResult.destinations IsNot Nothing Then 'can be null if all sends were OK
                 For Each DestinationRecord In pDestinations
                     If DestinationRecord IsNot Nothing Then
-                        For Each ResultItem As MessagingService.IMSendResultItem In IMSendResult.destinations
+                        For Each ResultItem As MessagingService.IMSendResultItem In SendResult.destinations
                             ' Results are matched to destinations by mailbox number, and the first
                             ' matching result wins.
                             If ResultItem.key = DestinationRecord.MailboxNumber Then
