@@ -19,9 +19,9 @@ Public Class MessagingResult
         MyBase.New()
     End Sub
 
-    Public Sub New(ByVal Dest As AlcStatus)
+    Public Sub New(ByVal Src As AlcStatus)
         MyBase.New()
-        Me.SetFromBase(Dest)
+        Me.SetFromBase(Src)
     End Sub
 
     Public Shadows ReadOnly Property code() As Integer
@@ -37,11 +37,11 @@ Public Class MessagingResult
     End Property
 
     <ComVisible(False)> _
-    Public Sub SetFromBase(ByVal Dest As AlcStatus)
+    Public Sub SetFromBase(ByVal Src As AlcStatus)
         ' A missing status resets code to 0 but leaves label unchanged.
-        If Not Dest Is Nothing Then
-            MyBase.code = Dest.code
-            MyBase.label = Dest.label
+        If Not Src Is Nothing Then
+            MyBase.code = Src.code
+            MyBase.label = Src.label
         Else
             MyBase.code = 0
         End If
