@@ -375,7 +375,6 @@ Public Class MailBoxItem
         Dim destinations(pDestinations.GetLength(0)) As MessagingService.IMDestination
         index = 0
         Dim headers As MessagingService.IMSendHeaders
-        Dim ex As Exception
         Try
             If Not MsgHeader Is Nothing AndAlso Not MsgHeader.msgId Is Nothing Then
                 For Each dest In pDestinations
@@ -412,7 +411,7 @@ Public Class MailBoxItem
                     Next
                 End If
             End If
-        Catch ex
+        Catch ex As Exception
             Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Exception, "ForwardNoHeader exception occur: " & ex.ToString())
         End Try
         Return State
