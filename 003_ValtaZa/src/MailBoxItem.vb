@@ -139,8 +139,7 @@ Public Class MailBoxItem
     <DispId(5)> _
     Public ReadOnly Property Type() As aocMessageType
         Get
-            Dim msgType As aocMessageType = CType(_MsgHeader.type, aocMessageType)
-            Return msgType
+            Return CType(_MsgHeader.type, aocMessageType)
         End Get
     End Property
 
@@ -376,7 +375,6 @@ Public Class MailBoxItem
         Dim destinations(pDestinations.GetLength(0)) As MessagingService.IMDestination
         index = 0
         Dim headers As MessagingService.IMSendHeaders
-        Dim ex As Exception
         Try
             If Not MsgHeader Is Nothing AndAlso Not MsgHeader.msgId Is Nothing Then
                 For Each dest In pDestinations
@@ -413,7 +411,7 @@ Public Class MailBoxItem
                     Next
                 End If
             End If
-        Catch ex
+        Catch ex As Exception
             Log_const.MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Exception, "ForwardNoHeader exception occur: " & ex.ToString())
         End Try
         Return State
@@ -422,7 +420,6 @@ Public Class MailBoxItem
     <DispId(25)> _
     Public Function ChangeReadStatus(ByVal newUnreadState As Boolean) As MessagingResult
         Dim status As MessagingService.AlcStatus = Nothing
-        Dim ret As MessagingResult
         Try
             If Not MsgHeader Is Nothing AndAlso Not MsgHeader.msgId Is Nothing Then
                 ' True marks the message as new (unread), and False marks it read.
@@ -438,8 +435,7 @@ Public Class MailBoxItem
         ' With no header or a failed call, status stays Nothing and the result is built from
         ' Nothing. The local header and ReadStatusChanged change only when MsgHeader is
         ' reassigned.
-        ret = New MessagingResult(status)
-        Return ret
+        Return New MessagingResult(status)
     End Function
 
 End Class
