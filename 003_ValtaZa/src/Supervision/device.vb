@@ -401,7 +401,7 @@ Public Class Device
                 If Not supervision.staticState.forwardState.targetNumber Is Nothing Then
                     ' Trailing spaces are trimmed, so a space-padded number compares equal to the
                     ' stored one and raises no extra event.
-                    Destination = CStr(supervision.staticState.forwardState.targetNumber).TrimEnd(" "c)
+                    Destination = supervision.staticState.forwardState.targetNumber.TrimEnd(" "c)
                 End If
                 If supervision.staticState.forwardState.durationSpecified Then
                 End If

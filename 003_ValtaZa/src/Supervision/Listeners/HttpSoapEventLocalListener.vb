@@ -32,8 +32,8 @@ Namespace Supervision.Listeners
         Public Sub New(ByVal site As Site, Optional ByVal proxy As System.Net.IWebProxy = Nothing)
             MyBase.New()
             Me.m_site = site
-            m_Hostname = CStr(m_site.IPAddress)
-            m_Port = CStr(m_site.Port)
+            m_Hostname = m_site.IPAddress
+            m_Port = m_site.Port
 
             ' Supervision is read once here, so a later change to the site's Supervision is not
             ' seen by this listener.
