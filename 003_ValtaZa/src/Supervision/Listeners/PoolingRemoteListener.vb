@@ -56,11 +56,11 @@ Public Class PoolingRemoteListener
         'makes the procedure calls on the XML Supervision Proxy
         m_xmlSupervision = DirectCast(RetryProxy.CreateProxy(GetType(XmlSupervisionService)), XmlSupervisionService)
 
-        DirectCast(m_xmlApp, HttpWebClientProtocol).Proxy = m_WebProxy
-        DirectCast(m_xmlSupervision, HttpWebClientProtocol).Proxy = m_WebProxy
+        m_xmlApp.Proxy = m_WebProxy
+        m_xmlSupervision.Proxy = m_WebProxy
 
-        DirectCast(m_xmlApp, WebClientProtocol).ConnectionGroupName = m_site.Name
-        DirectCast(m_xmlSupervision, WebClientProtocol).ConnectionGroupName = m_site.Name
+        m_xmlApp.ConnectionGroupName = m_site.Name
+        m_xmlSupervision.ConnectionGroupName = m_site.Name
 
         StartThread()
 
