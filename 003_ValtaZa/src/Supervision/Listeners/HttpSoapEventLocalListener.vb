@@ -99,7 +99,7 @@ Namespace Supervision.Listeners
 
                         ' Assigning the WithEvents field moves the Handles wiring to this session
                         ' object, so events come from whichever session was fetched last.
-                        service = Me.m_supervision.Session.ExtensionItems(CType(AocPhoneExtensions.SupervisionExtension, Object)).session
+                        service = Me.m_supervision.Session.ExtensionItems(AocPhoneExtensions.SupervisionExtension).session
 
                         If service IsNot Nothing Then
                             Dim alcStatus As SupervisionService.AlcStatus = service.subscribe()
@@ -141,7 +141,7 @@ Namespace Supervision.Listeners
         Public Overrides Sub Snapshot()
             Try
                 If (Me.m_supervision IsNot Nothing) AndAlso (Me.m_supervision.Session IsNot Nothing) AndAlso (Me.m_supervision.Session.ExtensionItems.Count > 0) Then
-                    service = Me.m_supervision.Session.ExtensionItems(CType(AocPhoneExtensions.SupervisionExtension, Object)).session
+                    service = Me.m_supervision.Session.ExtensionItems(AocPhoneExtensions.SupervisionExtension).session
 
                     If service IsNot Nothing Then
                         Dim synchronizeResult As SupervisionService.SynchronizeResult = service.snapshot()
@@ -203,7 +203,7 @@ Namespace Supervision.Listeners
         Public Overrides Sub UnSubscribe()
             Try
                 If (Me.m_supervision IsNot Nothing) AndAlso (Me.m_supervision.Session IsNot Nothing) AndAlso (Me.m_supervision.Session.ExtensionItems.Count > 0) Then
-                    service = Me.m_supervision.Session.ExtensionItems(CType(AocPhoneExtensions.SupervisionExtension, Object)).session
+                    service = Me.m_supervision.Session.ExtensionItems(AocPhoneExtensions.SupervisionExtension).session
 
                     If service IsNot Nothing Then
                         Dim alcStatus As SupervisionService.AlcStatus = service.unsubscribe()
