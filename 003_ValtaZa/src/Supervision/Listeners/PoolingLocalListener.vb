@@ -100,7 +100,7 @@ Public Class PoolingLocalListener
         Dim responseSupervision As SuperviseResult = Nothing
         Try
             If Not m_bIsConnected AndAlso Not m_supervision Is Nothing AndAlso Not m_supervision.Session Is Nothing AndAlso m_supervision.Session.ExtensionItems.Count > 0 Then
-                service = m_supervision.Session.ExtensionItems.Item(1).session
+                service = m_supervision.Session.ExtensionItems.Item(AocPhoneExtensions.SupervisionExtension).session
 
                 If Not service Is Nothing Then
                     Dim requestSupervision As New Invoke
@@ -170,7 +170,7 @@ Public Class PoolingLocalListener
 
         Try
             If Not m_supervision Is Nothing AndAlso Not m_supervision.Session Is Nothing AndAlso m_supervision.Session.ExtensionItems.Count > 0 Then
-                service = m_supervision.Session.ExtensionItems.Item(1).session
+                service = m_supervision.Session.ExtensionItems.Item(AocPhoneExtensions.SupervisionExtension).session
 
                 If Not service Is Nothing Then
                     Dim requestSupervision As New Invoke
@@ -222,7 +222,7 @@ Public Class PoolingLocalListener
             If Not m_site Is Nothing AndAlso Not m_supervision Is Nothing Then
                 If (Not m_supervision.Session Is Nothing) Then
                     If m_supervision.Session.ExtensionItems.Count > 0 Then
-                        service = m_supervision.Session.ExtensionItems.Item(1).session
+                        service = m_supervision.Session.ExtensionItems.Item(AocPhoneExtensions.SupervisionExtension).session
 
                         If Not service Is Nothing Then
                             request = New Invoke
