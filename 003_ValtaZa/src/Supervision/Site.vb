@@ -229,27 +229,27 @@ Namespace Supervision
         ''' <returns></returns>
         ''' <remarks></remarks>
         Private Function InitializeSite() As Boolean
-            Dim errPropId As Integer = 0
+            Dim propRead As Integer = 0
             Dim PortHttp As Integer = 0
             Dim PortHttps As Integer = 0
             Dim SiteType As Integer
 
             If Not (Me.m_Node Is Nothing) Then
 
-                If m_Node.ReadPropertyString("Guid", m_GUID, errPropId) = 0 Then
-                    If errPropId = 0 Then
+                If m_Node.ReadPropertyString("Guid", m_GUID, propRead) = 0 Then
+                    If propRead = 0 Then
                         m_GUID = ""
                     End If
                 End If
 
-                If m_Node.ReadPropertyString("Name", m_Name, errPropId) = 0 Then
-                    If errPropId = 0 Then
+                If m_Node.ReadPropertyString("Name", m_Name, propRead) = 0 Then
+                    If propRead = 0 Then
                         m_Name = ""
                     End If
                 End If
 
 
-                If m_Node.ReadPropertyInt("SiteType", SiteType, errPropId) = 0 Then
+                If m_Node.ReadPropertyInt("SiteType", SiteType, propRead) = 0 Then
                     If SiteType And 8 Then
                         m_siteLocation = SiteLocation.Local
                     Else
@@ -277,19 +277,19 @@ Namespace Supervision
 
                 If (m_siteLocation = SiteLocation.Local And m_IPAddress = String.Empty) Or m_siteLocation = SiteLocation.Remote Then
 
-                    If m_Node.ReadPropertyString("IPaddress", m_IPAddress, errPropId) = 0 Then
-                        If errPropId = 0 Then
+                    If m_Node.ReadPropertyString("IPaddress", m_IPAddress, propRead) = 0 Then
+                        If propRead = 0 Then
                             m_IPAddress = ""
                         End If
                     End If
 
-                    If m_Node.ReadPropertyInt("HttpsPort", PortHttps, errPropId) = 0 Then
-                        If errPropId = 0 Then PortHttps = 0
+                    If m_Node.ReadPropertyInt("HttpsPort", PortHttps, propRead) = 0 Then
+                        If propRead = 0 Then PortHttps = 0
                     End If
 
                     If PortHttps = -1 Then
-                        If m_Node.ReadPropertyInt("HttpPort", PortHttp, errPropId) = 0 Then
-                            If errPropId = 0 Then
+                        If m_Node.ReadPropertyInt("HttpPort", PortHttp, propRead) = 0 Then
+                            If propRead = 0 Then
                                 PortHttp = 0
                             End If
 
@@ -312,7 +312,7 @@ Namespace Supervision
         Private Function InitializeDeviceCollection(Optional ByVal bReReadUsers As Boolean = False) As Boolean
 
 
-            Dim iErrprop As Integer
+            Dim propRead As Integer
 
             If m_Devices Is Nothing Then
                 m_Devices = New DeviceCollection(Me)
@@ -320,9 +320,9 @@ Namespace Supervision
             If Not (Me.m_Node Is Nothing) Then
 
                 If bReReadUsers Then
-                    Dim ilong As Integer
+                    Dim nodeInfoRead As Integer
                     Dim nodeInfoPresent As Integer
-                    If m_Node.ReadPropertyInt("NodeInfo", nodeInfoPresent, ilong) = 0 Then
+                    If m_Node.ReadPropertyInt("NodeInfo", nodeInfoPresent, nodeInfoRead) = 0 Then
                         If nodeInfoPresent = 0 Then
                             If AocCentralServices.ReReadNodeProfile(m_GUID) = 0 Then
                                 MyGLog.Add(AocCommon.Assembly.Supervision, AocCommon.Severity.Information, AocCommon.Category.Method, "Node Synchronization done")
@@ -342,20 +342,20 @@ Namespace Supervision
 
                         For Each ashortUser As AocCS.CSShortUser In aUsers
 
-                            If ashortUser.ReadPropertyString("User_name", sName, iErrprop) = 0 Then
-                                If iErrprop = 0 Then
+                            If ashortUser.ReadPropertyString("User_name", sName, propRead) = 0 Then
+                                If propRead = 0 Then
                                     sName = ""
                                 End If
                             End If
 
-                            If ashortUser.ReadPropertyString("User_firstName", sFirstName, iErrprop) = 0 Then
-                                If iErrprop = 0 Then
+                            If ashortUser.ReadPropertyString("User_firstName", sFirstName, propRead) = 0 Then
+                                If propRead = 0 Then
                                     sFirstName = ""
                                 End If
                             End If
 
-                            If ashortUser.ReadPropertyString("User_mainNumber", sPrimaryNumber, iErrprop) = 0 Then
-                                If iErrprop = 0 Then
+                            If ashortUser.ReadPropertyString("User_mainNumber", sPrimaryNumber, propRead) = 0 Then
+                                If propRead = 0 Then
                                     sPrimaryNumber = ""
                                 End If
                             End If
