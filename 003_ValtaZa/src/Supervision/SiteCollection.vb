@@ -179,13 +179,13 @@ Namespace Supervision
         ''' Returns True once the task is queued. It returns False only when no site has this GUID.
         ''' </summary>
         Public Function Connect(ByVal siteGuid As String, ByVal CnxMode As ConnectionMode) As Boolean
-            Dim site1 As Site
-            For Each site1 In Me
-                If (site1.GUID.Equals(siteGuid)) Then
+            Dim site As Site
+            For Each site In Me
+                If (site.GUID.Equals(siteGuid)) Then
                     ' Insert code to execute connection command as a pooling task.
                     Dim wo As New Threading.ManualResetEvent(False)
                     ' Queue the task.
-                    Dim ti As New TaskInfo(site1, ConnectionCommand.Connect, CnxMode)
+                    Dim ti As New TaskInfo(site, ConnectionCommand.Connect, CnxMode)
                     ' The event is never signalled, so with a zero timeout and run-once set, the
                     ' callback fires at once on a pool thread as a timeout.
                     ti.Handle = ThreadPool.RegisterWaitForSingleObject(wo, New WaitOrTimerCallback(AddressOf SitesConnectionManagementProc), ti, 0, True)
@@ -195,23 +195,23 @@ Namespace Supervision
             Next
         End Function
         Public Function Connect(ByVal CnxMode As ConnectionMode) As Boolean
-            Dim site1 As Site
-            For Each site1 In Me
+            Dim site As Site
+            For Each site In Me
                 ' Insert code to execute connection command as a pooling task.
                 Dim wo As New Threading.ManualResetEvent(False)
                 ' Queue the task.
-                Dim ti As New TaskInfo(site1, ConnectionCommand.Connect, CnxMode)
+                Dim ti As New TaskInfo(site, ConnectionCommand.Connect, CnxMode)
                 ti.Handle = ThreadPool.RegisterWaitForSingleObject(wo, New WaitOrTimerCallback(AddressOf SitesConnectionManagementProc), ti, 0, True)
             Next
             Return True
         End Function
         Public Function Disconnect() As Boolean
-            Dim site1 As Site
+            Dim site As Site
             ' Insert code to execute connection command as a pooling task.
-            For Each site1 In Me
+            For Each site In Me
                 Dim wo As New Threading.ManualResetEvent(False)
                 ' Queue the task.
-                Dim ti As New TaskInfo(site1, ConnectionCommand.Disconnect, ConnectionMode.Pooling)
+                Dim ti As New TaskInfo(site, ConnectionCommand.Disconnect, ConnectionMode.Pooling)
                 ti.Handle = ThreadPool.RegisterWaitForSingleObject(wo, New WaitOrTimerCallback(AddressOf SitesConnectionManagementProc), ti, 0, True)
             Next
             Return True
