@@ -42,8 +42,8 @@ Public Class SynchronizeProcess
     Public Sub Run()
         Dim timerStart As Date
         Dim timerStop As Date
-        Dim serialSynchronize As TimeSpan
-        Dim serial As Integer = 0
+        Dim elapsed As TimeSpan
+        Dim elapsedMs As Integer = 0
         Dim bConnected As Boolean = False
 
         Do While True
@@ -78,17 +78,17 @@ Public Class SynchronizeProcess
             End If
 
             timerStop = Date.Now
-            serialSynchronize = timerStop.Subtract(timerStart)
+            elapsed = timerStop.Subtract(timerStart)
             ' Pads each cycle to about one second. For example, work taking 250 ms is followed by
             ' a 750 ms wait.
-            serial = CInt(serialSynchronize.TotalMilliseconds)
+            elapsedMs = CInt(elapsed.TotalMilliseconds)
 
             ' Log greater than one second
-            If serial > 1000 Then
-                Log_const.MyGLog.Add(Assembly.ValtaZaServer, Severity.INFO, Category.SUPERVISION, "Listener request done in " & serial.ToString() & " milliseconds!")
+            If elapsedMs > 1000 Then
+                Log_const.MyGLog.Add(Assembly.ValtaZaServer, Severity.INFO, Category.SUPERVISION, "Listener request done in " & elapsedMs.ToString() & " milliseconds!")
             Else
                 ' Nothing sets m_EventTimer, so this is a plain timed wait.
-                m_EventTimer.WaitOne(1000 - serial, True)
+                m_EventTimer.WaitOne(1000 - elapsedMs, True)
             End If
         Loop
 
