@@ -215,7 +215,7 @@ Public Class PoolingLocalListener
     Protected Overrides Sub Synchronize()
         Dim responseSynchronize As SynchronizeResult = Nothing
         Dim request As Invoke
-        Dim d As Device
+        Dim dev As Device
         Dim deviceFound As Boolean
 
         Try
@@ -251,12 +251,12 @@ Public Class PoolingLocalListener
                                                         deviceFound = False
                                                         ' The loop exits right after RemoveDevice, so the
                                                         ' enumeration never continues over the changed list.
-                                                        For Each d In m_site.Devices
-                                                            If d.Number.Equals(d_update.number) Then
+                                                        For Each dev In m_site.Devices
+                                                            If dev.Number.Equals(d_update.number) Then
                                                                 If d_update.status = AlcDeviceStatus.DELETED Then
-                                                                    m_site.Devices.RemoveDevice(d)
+                                                                    m_site.Devices.RemoveDevice(dev)
                                                                 Else
-                                                                    m_site.Devices.DoDeviceModified(New DeviceEventArgs(d))
+                                                                    m_site.Devices.DoDeviceModified(New DeviceEventArgs(dev))
                                                                 End If
                                                                 deviceFound = True
                                                                 Exit For
@@ -282,11 +282,11 @@ Public Class PoolingLocalListener
                                         ' An unknown number gets a new device, which is then given
                                         ' this entry.
                                         If Not responseSynchronize.supervisions Is Nothing Then
-                                            For Each s As SupervisionService.Supervision In responseSynchronize.supervisions
+                                            For Each supervisionItem As SupervisionService.Supervision In responseSynchronize.supervisions
                                                 deviceFound = False
-                                                For Each d In m_site.Devices
-                                                    If d.Number.Equals(s.number) Then
-                                                        d.UpdateDevice(s)
+                                                For Each dev In m_site.Devices
+                                                    If dev.Number.Equals(supervisionItem.number) Then
+                                                        dev.UpdateDevice(supervisionItem)
                                                         deviceFound = True
                                                         Exit For
                                                     End If
@@ -295,9 +295,9 @@ Public Class PoolingLocalListener
                                                 ' If the device is not in the swithcboard model
                                                 ' then a new device is created and added in the site
                                                 If deviceFound = False Then
-                                                    d = New Device("", "", s.number, m_site)
-                                                    m_site.Devices.AddDevice(d)
-                                                    d.UpdateDevice(s)
+                                                    dev = New Device("", "", supervisionItem.number, m_site)
+                                                    m_site.Devices.AddDevice(dev)
+                                                    dev.UpdateDevice(supervisionItem)
                                                 End If
                                             Next
                                         End If
