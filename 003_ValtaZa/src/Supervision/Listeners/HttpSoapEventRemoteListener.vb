@@ -282,24 +282,24 @@ Namespace Supervision.Listeners
             Try
                 If Not (m_xmlSupervision Is Nothing) Then
                     Dim snapshotResult As ValtaZa.SupervisionService.SynchronizeResult = m_xmlSupervision.snapshot(m_SessionID)
-                    Dim snpstpbx As ValtaZa.SupervisionService.Supervision
+                    Dim supervisionItem As ValtaZa.SupervisionService.Supervision
                     If Not (snapshotResult Is Nothing) AndAlso Not (snapshotResult.status Is Nothing) Then
                         If snapshotResult.status.code = 0 Then
                             If Not (snapshotResult.supervisions Is Nothing) Then
-                                For Each snpstpbx In snapshotResult.supervisions
+                                For Each supervisionItem In snapshotResult.supervisions
                                     Dim bFound As Boolean = False
                                     Dim dev As Device
                                     For Each dev In m_site.Devices
-                                        If dev.Number.Equals(snpstpbx.number) Then
-                                            dev.UpdateDevice(snpstpbx)
+                                        If dev.Number.Equals(supervisionItem.number) Then
+                                            dev.UpdateDevice(supervisionItem)
                                             bFound = True
                                             Exit For
                                         End If
                                     Next
                                     If Not bFound Then
-                                        dev = New Device("", "", snpstpbx.number, m_site)
+                                        dev = New Device("", "", supervisionItem.number, m_site)
                                         m_site.Devices.AddDevice(dev)
-                                        dev.UpdateDevice(snpstpbx)
+                                        dev.UpdateDevice(supervisionItem)
                                     End If
                                 Next
                             End If
