@@ -144,14 +144,14 @@ Namespace Supervision
 #Region "Public Properties"
         Public ReadOnly Property Count() As Integer
             Get
-                Dim temp As Integer
-                temp = m_Device.Count
+                Dim currentCount As Integer
+                currentCount = m_Device.Count
 
                 ' Logs only when the count differs from the previous read of this property.
-                If temp <> m_Count Then
-                    m_Count = temp
+                If currentCount <> m_Count Then
+                    m_Count = currentCount
 
-                    MyGLog.Add(MeAssembly.sv_dial, Severity.sv_debug, Category.debug, "Timer Ext -> count = " + CStr(temp) + "(" + CStr(TimeOfDay) + ")")
+                    MyGLog.Add(MeAssembly.sv_dial, Severity.sv_debug, Category.debug, "Timer Ext -> count = " + CStr(currentCount) + "(" + CStr(TimeOfDay) + ")")
                 End If
 
                 Return m_Device.Count
