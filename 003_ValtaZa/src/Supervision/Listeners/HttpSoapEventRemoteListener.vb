@@ -356,7 +356,7 @@ Namespace Supervision.Listeners
                     Dim stpSubInv As New ValtaZa.AppService.StopSubscribeInvoke
                     stpSubInv.applicationId = "OXOWebServices"
                     stpSubInv.subscribeId = m_EventSubscribeID
-                    Dim eventStopRes As ValtaZa.AppService.AlcStatus = m_xmlApp.stopSubscribeApp(stpSubInv)
+                    m_xmlApp.stopSubscribeApp(stpSubInv)
 
                     m_soapEvent.Dispose()
                     m_soapEvent = Nothing
