@@ -222,46 +222,36 @@ Friend Class TapiSingleton
 
     Public Shared ReadOnly Property CountryCode() As String
         Get
-            Dim T2sCountryCode As String
             findTelephonySettings()
-            T2sCountryCode = mvarCountryCode
-            Return T2sCountryCode
+            Return mvarCountryCode
         End Get
     End Property
 
     Public Shared ReadOnly Property AreaCode() As String
         Get
-            Dim T2sAreaCode As String
             findTelephonySettings()
-            T2sAreaCode = mvarAreaCode
-            Return T2sAreaCode
+            Return mvarAreaCode
         End Get
     End Property
 
     Public Shared ReadOnly Property OutsideAccess() As String
         Get
-            Dim T2sOutsideAccess As String
             findTelephonySettings()
-            T2sOutsideAccess = mvarOutsideAccess
-            Return T2sOutsideAccess
+            Return mvarOutsideAccess
         End Get
     End Property
 
     Public Shared ReadOnly Property LongDistanceAccess() As String
         Get
-            Dim T2sLongDistanceAccess As String
             findTelephonySettings()
-            T2sLongDistanceAccess = mvarLongDistanceAccess
-            Return T2sLongDistanceAccess
+            Return mvarLongDistanceAccess
         End Get
     End Property
 
     Public Shared ReadOnly Property InterAreaPrefix() As String
         Get
-            Dim T2sInterAreaPrefix As String
             findTelephonySettings()
-            T2sInterAreaPrefix = mvarInterAreaPrefix
-            Return T2sInterAreaPrefix
+            Return mvarInterAreaPrefix
         End Get
     End Property
 
