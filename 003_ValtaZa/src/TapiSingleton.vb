@@ -88,21 +88,21 @@ Friend Class TapiSingleton
         ' it stays Nothing and the lookup runs again on the next call.
         If (mvarOutsideAccess Is Nothing) Then
             Dim regSettings As New aocutils.CRegSettings
-            Dim s_CurrentID As Long
+            Dim currentId As Long
             Dim bUseExtensionItem As Boolean = False
 
             regSettings.Company = "Microsoft"
             ' &H80000002 is HKEY_LOCAL_MACHINE. CurrentID selects which dialing location is in
             ' use.
-            s_CurrentID = regSettings.GetDwordRegistryValue( _
+            currentId = regSettings.GetDwordRegistryValue( _
                 &H80000002, _
                 "Software\Microsoft\Windows\CurrentVersion\Telephony\Locations", _
                 "CurrentID", "")
             ' A negative ID means there is no current location, so the defaults below are used.
-            If s_CurrentID >= 0 Then
+            If currentId >= 0 Then
                 Dim reLookLikeANumber As System.Text.RegularExpressions.Regex
                 Dim ncountrycode As Integer
-                Dim S_InterAreaPrefix As String
+                Dim longDistanceRule As String
 
                 ' If TAPI could not initialise, m_tapi stays Nothing. The Addresses call below
                 ' then throws, and the Catch sends the code to the extension-item fallback.
@@ -145,7 +145,7 @@ Friend Class TapiSingleton
                             ' the first match wins.
                             For Each oItem In m_oLocations
                                 m_oLocation = oItem
-                                If m_oLocation.PermanentLocationID = s_CurrentID Then
+                                If m_oLocation.PermanentLocationID = currentId Then
                                     mvarOutsideAccess = m_oLocation.LocalAccessCode.ToString
                                     m_TelephonyOutsideAccess = mvarOutsideAccess
                                     Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Informational, LANRALIN_TAPI_ADDRESS_SPECIFIC_LOGGING, "findTelephonySettings() OutsideAccess: " & mvarOutsideAccess)
@@ -179,12 +179,12 @@ Friend Class TapiSingleton
 
                     ' Reads the long-distance rule for this country. If the value is missing, "0"
                     ' is used.
-                    S_InterAreaPrefix = regSettings.GetSettingFromHKey( _
+                    longDistanceRule = regSettings.GetSettingFromHKey( _
                                         &H80000002, _
                                         "Windows\CurrentVersion\Telephony\Country List", _
                                         CStr(ncountrycode), _
                                         "LongDistanceRule", "0")
-                    mvarInterAreaPrefix = reLookLikeANumber.Replace(S_InterAreaPrefix, "")
+                    mvarInterAreaPrefix = reLookLikeANumber.Replace(longDistanceRule, "")
                     Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Informational, LANRALIN_TAPI_ADDRESS_SPECIFIC_LOGGING, "findTelephonySettings() InterAreaPrefix: " & mvarInterAreaPrefix)
                 Catch e As COMException
                     Log_const.MyGLog.Add(Assembly.ValtaZa, Severity.Error, Category.Remote, "findTelephonySettings() TAPI Error: " + e.Message)
