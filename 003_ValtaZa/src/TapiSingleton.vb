@@ -95,7 +95,7 @@ Friend Class TapiSingleton
             ' &H80000002 is HKEY_LOCAL_MACHINE. CurrentID selects which dialing location is in
             ' use.
             currentId = regSettings.GetDwordRegistryValue( _
-                &H80000002, _
+                aocutils.CRegSettings.CST_HKEY.HKEY_LOCAL_MACHINE, _
                 "Software\Microsoft\Windows\CurrentVersion\Telephony\Locations", _
                 "CurrentID", "")
             ' A negative ID means there is no current location, so the defaults below are used.
@@ -180,7 +180,7 @@ Friend Class TapiSingleton
                     ' Reads the long-distance rule for this country. If the value is missing, "0"
                     ' is used.
                     longDistanceRule = regSettings.GetSettingFromHKey( _
-                                        &H80000002, _
+                                        aocutils.CRegSettings.CST_HKEY.HKEY_LOCAL_MACHINE, _
                                         "Windows\CurrentVersion\Telephony\Country List", _
                                         CStr(ncountrycode), _
                                         "LongDistanceRule", "0")
