@@ -312,7 +312,7 @@ Imports acttllib
         <DispId(10)> _
         Public Function TranslateAddress() As Boolean
             Dim bError As Boolean = False
-            Dim cn As ITAddressTranslationInfo
+            Dim oTranslationInfo As ITAddressTranslationInfo
             Dim nCountryCode As Integer
             Dim rgxBrackets, rgxNoKeyboardChar, rgxNormalizeNumber As System.Text.RegularExpressions.Regex
 
@@ -484,7 +484,7 @@ Imports acttllib
 
             oTapi = TapiSingleton.GetTapiInstance
 
-            Dim itaddressxln As ITAddressTranslation
+            Dim oAddressTranslation As ITAddressTranslation
 
             Try
                 'Insert a space between countrycode and national access
@@ -499,13 +499,13 @@ Imports acttllib
 
                 Try
                     ' TAPI collections are 1-based, so this is the first address TAPI reports.
-                    itaddressxln = CType(oTapi.Addresses(1), ITAddressTranslation)
+                    oAddressTranslation = CType(oTapi.Addresses(1), ITAddressTranslation)
 
                     ' Compare tapi digit translation
-                    cn = itaddressxln.TranslateAddress(mvarCanonicalNumber, Nothing, TranslateOption)
+                    oTranslationInfo = oAddressTranslation.TranslateAddress(mvarCanonicalNumber, Nothing, TranslateOption)
 
                     '   return the dialable number
-                    mvarDialableNumber = cn.DialableString
+                    mvarDialableNumber = oTranslationInfo.DialableString
 
                 Catch ex As Exception
                     ' Any failure in this block, including a missing first address, switches to
@@ -516,10 +516,10 @@ Imports acttllib
 
                 If bError Then
                     Try
-                        Dim csa As acttllib.ExtensionItem
-                        csa = New acttllib.ExtensionItemClass
-                        If Not csa Is Nothing Then
-                            With csa
+                        Dim oExtensionItem As acttllib.ExtensionItem
+                        oExtensionItem = New acttllib.ExtensionItemClass
+                        If Not oExtensionItem Is Nothing Then
+                            With oExtensionItem
                                 ' If the fallback also throws, the failure is only logged and the
                                 ' dialable number keeps the value it had before the TAPI step.
                                 .TranslateCanonicalNumber(mvarCanonicalNumber, mvarDialableNumber, mvarCanonicalNumber, TranslateOption)
@@ -533,7 +533,7 @@ Imports acttllib
 
                     '    mandatory for NA  / EUrope canonical translations
 
-                    If (bTranslateRes = False) Or ((cn.TranslationResults And LINETRANSLATERESULT.CANONICAL) = 0) Then
+                    If (bTranslateRes = False) Or ((oTranslationInfo.TranslationResults And LINETRANSLATERESULT.CANONICAL) = 0) Then
                         ' the canonical number has been changed and the dialing prefix added
                         ' therefore, correct the canonical number
                         mvarCanonicalNumber = mvarNumber
