@@ -314,7 +314,7 @@ Imports acttllib
             Dim bError As Boolean = False
             Dim oTranslationInfo As ITAddressTranslationInfo
             Dim nCountryCode As Integer
-            Dim rgxBrackets, rgxNoKeyboardChar, rgxNormalizeNumber As System.Text.RegularExpressions.Regex
+            Dim rgxBrackets, rgxNoKeyboardChar As System.Text.RegularExpressions.Regex
 
             ' Nothing and empty input clear all three number fields and return False; m_Origin is
             ' left unchanged.
@@ -342,7 +342,6 @@ Imports acttllib
             ' Drops every character outside the dialable and separator set; separators left here
             ' are removed later by ExtractSignificantDigits.
             rgxNoKeyboardChar = New System.Text.RegularExpressions.Regex("([^0-9#*A-DTP\[\]\(\)\/ +-:.\x0a\x0c])", System.Text.RegularExpressions.RegexOptions.Compiled)
-            rgxNormalizeNumber = New System.Text.RegularExpressions.Regex("([^0-9#*A-D])", System.Text.RegularExpressions.RegexOptions.Compiled)
 
             Dim sNumber As String = rgxNoKeyboardChar.Replace(mvarNumber, "")
 
