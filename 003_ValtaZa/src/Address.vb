@@ -876,14 +876,11 @@ Imports acttllib
             ' Shared and ByRef: the argument is overwritten with only 0-9, #, * and A-D, and the
             ' new length is returned. Example: "T01-23 45" becomes "012345", 6. "+" is removed
             ' too, so callers test for "+" before calling.
-            Dim CsRes As String
-
             Dim rgxDelAdrChars As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("([^0-9#*A-D])", System.Text.RegularExpressions.RegexOptions.Compiled)
 
-            CsRes = rgxDelAdrChars.Replace(csString, "")
-            csString = CsRes
+            csString = rgxDelAdrChars.Replace(csString, "")
 
-            Return csRes.Length
+            Return csString.Length
         End Function
 
         '   Assign
