@@ -758,7 +758,7 @@ Imports acttllib
 
             If MinExternalAddressSize = 0 Then
                 ' A value of 0 means no setting, so 5 digits becomes the internal/external limit.
-                nMinAdrSize = 5
+                nMinAdrSize = MIN_ADDRESS_SIZE
             Else
                 nMinAdrSize = CInt(MinExternalAddressSize)
             End If
