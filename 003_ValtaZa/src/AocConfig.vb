@@ -24,8 +24,8 @@ Public Class AocConfig
         Dim LineNameProperty As New cCSProperty(AOC_ValtaZa_PREFERENCE_KEY, "Preferred Line", False)
         Dim LineAddressProperty As New cCSProperty("Software\Lormevan\4902\AOCPhone\Settings", "CurrentEDN", False)
         ' CS info
-        Dim CSIPAddress As New cCSProperty("Software\Lormevan\4902\AOCPhone\Settings", "CSIpAddress", False)
-        Dim CSPort As New cCSProperty("Software\Lormevan\4902\AOCPhone\Settings", "CSPort", False)
+        Dim CSIPAddressProperty As New cCSProperty("Software\Lormevan\4902\AOCPhone\Settings", "CSIpAddress", False)
+        Dim CSPortProperty As New cCSProperty("Software\Lormevan\4902\AOCPhone\Settings", "CSPort", False)
 
         ' Load
         LoginReg.ReadReg()
@@ -51,10 +51,10 @@ Public Class AocConfig
         LineAddressProperty.ReadReg()
         LineAddress = LineAddressProperty.RegValueData
 
-        CSIPAddress.ReadReg()
-        Me.CSIPAddress = CSIPAddress.RegValueData
-        CSPort.ReadReg()
-        Me.CSPort = CSPort.RegValueData
+        CSIPAddressProperty.ReadReg()
+        Me.CSIPAddress = CSIPAddressProperty.RegValueData
+        CSPortProperty.ReadReg()
+        Me.CSPort = CSPortProperty.RegValueData
 
         ' No attached line yet
         AssociatedLine = -1
