@@ -51,13 +51,13 @@ Namespace Configuration
 					confReader.XmlResolver = Nothing
 					docSettings.Load(confReader)
 				End Using
-				Dim nl As XmlNodeList = docSettings.GetElementsByTagName("assemblySettings")
-				For Each docNode As XmlNode In nl
+				Dim settingsNodes As XmlNodeList = docSettings.GetElementsByTagName("assemblySettings")
+				For Each docNode As XmlNode In settingsNodes
 					If docNode.LocalName = "assemblySettings" Then
-						Dim dhnd As New DictionarySectionHandler
+						Dim sectionHandler As New DictionarySectionHandler
 						' Only the first assemblySettings element is read; its add entries become
 						' the key/value pairs.
-						Return CType(dhnd.Create(Nothing, Nothing, docNode), IDictionary)
+						Return CType(sectionHandler.Create(Nothing, Nothing, docNode), IDictionary)
 					End If
 				Next
             Catch ex As Exception
