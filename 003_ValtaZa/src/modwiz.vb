@@ -127,15 +127,7 @@ Friend Module modwiz
 	''' strEDNEx are skipped only when strIPEDN is not blank, so strEDNEx has no effect on its own.
 	''' </summary>
 	Public Function GetSubKeys(ByRef hKey As Integer, ByRef SubKey As String, ByRef col As Collection, ByRef strIPEDN As String, Optional ByRef strEDNEx As String = "") As Boolean
-		Dim phkResult As Short
 		Dim boolInCol As Boolean
-		Dim lUserDefined As Boolean
-		Dim sName As String
-		Dim sClass As String
-		Dim FinishTime As FILETIME
-		Dim lszName As Integer
-		Dim lszClass As Integer
-		Dim i As Short
 		
 		Dim key As RegistryKey
         Dim clef As RegistryKey = Nothing
@@ -207,15 +199,7 @@ Friend Module modwiz
 	''' Same as GetSubKeys, but "RTYUE" is kept and only strIPEDN is filtered out.
 	''' </summary>
 	Public Function GetFullSubKeys(ByRef hKey As Integer, ByRef SubKey As String, ByRef col As Collection, ByRef strIPEDN As String) As Boolean
-		Dim phkResult As Short
 		Dim boolInCol As Boolean
-		Dim lUserDefined As Boolean
-		Dim sName As String
-        Dim sClass As String
-		Dim FinishTime As FILETIME
-		Dim lszName As Integer
-		Dim lszClass As Integer
-		Dim i As Short
 		
 
 		Dim key As RegistryKey
