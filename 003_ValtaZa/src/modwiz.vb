@@ -136,8 +136,8 @@ Friend Module modwiz
         convertWIN322NETRegistryKey(hKey, clef)
         key = Nothing
 
-        Dim ets As [String]()
-        Dim lc As [String]
+        Dim subKeyNames As [String]()
+        Dim subKeyName As [String]
 
 		
 		' Trim makes a whitespace-only strIPEDN count as blank, which turns off the name filters.
@@ -155,19 +155,19 @@ Friend Module modwiz
 
             If Not key Is Nothing Then
 
-                ets = key.GetSubKeyNames()
+                subKeyNames = key.GetSubKeyNames()
 
 
-                For Each lc In ets
+                For Each subKeyName In subKeyNames
                     If boolInCol Then
-                        If Not lc.Equals("RTYUE") Then
-                            If lc <> strIPEDN And lc <> strEDNEx Then 'second filter need to keep test into confonom dialog...
-                                col.Add((lc)) 'si ca marche pas c'est ok on veut plus ce filtre la...
+                        If Not subKeyName.Equals("RTYUE") Then
+                            If subKeyName <> strIPEDN And subKeyName <> strEDNEx Then 'second filter need to keep test into confonom dialog...
+                                col.Add((subKeyName)) 'si ca marche pas c'est ok on veut plus ce filtre la...
                             End If
                         End If
                     Else
-                        If Not lc.Equals("RTYUE") Then
-                            col.Add((lc))
+                        If Not subKeyName.Equals("RTYUE") Then
+                            col.Add((subKeyName))
                         End If
                     End If
                 Next
@@ -175,7 +175,7 @@ Friend Module modwiz
                 ' True means the key has at least one subkey, even if every name was filtered out
                 ' and nothing was added to col. False means the key is missing, has no subkeys or
                 ' could not be read.
-                If ets.Length = 0 Then
+                If subKeyNames.Length = 0 Then
                     GetSubKeys = False
                 Else
                     GetSubKeys = True
@@ -207,8 +207,8 @@ Friend Module modwiz
         convertWIN322NETRegistryKey(hKey, clef)
         key = Nothing
 
-        Dim ets As [String]()
-        Dim lc As [String]
+        Dim subKeyNames As [String]()
+        Dim subKeyName As [String]
 		
 		If Len(Trim(strIPEDN)) > 0 Then
 			boolInCol = True
@@ -223,21 +223,21 @@ Friend Module modwiz
 
             If Not key Is Nothing Then
 
-                ets = key.GetSubKeyNames()
+                subKeyNames = key.GetSubKeyNames()
 
 
 
-                For Each lc In ets
+                For Each subKeyName In subKeyNames
                     If boolInCol Then
-                        If lc <> strIPEDN Then
-                            col.Add((lc))
+                        If subKeyName <> strIPEDN Then
+                            col.Add((subKeyName))
                         End If
                     Else
-                        col.Add((lc))
+                        col.Add((subKeyName))
                     End If
                 Next
 
-                If ets.Length = 0 Then
+                If subKeyNames.Length = 0 Then
                     GetFullSubKeys = False
                 Else
                     GetFullSubKeys = True
