@@ -263,15 +263,15 @@ Friend Module modwiz
 		key = Nothing
         convertWIN322NETRegistryKey(lPredefinedKey, pKey)
 		
-		Dim tmp As String
+		Dim subKeyName As String
 		' Collection indexes start at 1. Each item is tried on its own, and a failure is swallowed
 		' so the remaining items are still processed.
 		For i = 1 To col.Count
-			tmp = col.Item(i)
+			subKeyName = col.Item(i)
 			Try
                 key = pKey.OpenSubKey(sSubKeyRef, True)
                 If Not key Is Nothing Then
-                    key.DeleteSubKey(tmp)
+                    key.DeleteSubKey(subKeyName)
                     key.Close()
                 End If
 
