@@ -475,13 +475,11 @@ Friend Module modwiz
 	Public Function ReformatIPAddress(ByVal sData As String) As String
         ' Reformating with noms WIN32 IP address in dialog box. It contains 0 in groups of 3.
 		Dim sdatas As String
-        Dim s As String
 		Dim t As String
         Dim isNum As Decimal
 		
 		sdatas = String.Empty
-        s = sData
-		For Each t In s.Split(CType(".", Char()))
+		For Each t In sData.Split(CType(".", Char()))
 			
             Try
                 ' The converted number is never used. The call only decides, by throwing or not,
