@@ -474,11 +474,11 @@ Friend Module modwiz
 	
 	Public Function ReformatIPAddress(ByVal sData As String) As String
         ' Reformating with noms WIN32 IP address in dialog box. It contains 0 in groups of 3.
-		Dim sdatas As String
+		Dim sResult As String
 		Dim t As String
         Dim isNum As Decimal
 		
-		sdatas = String.Empty
+		sResult = String.Empty
 		For Each t In sData.Split(CType(".", Char()))
 			
             Try
@@ -487,15 +487,15 @@ Friend Module modwiz
                 isNum = Convert.ToDecimal(t)
                 t = t.TrimStart(CType("0", Char()))
                 If t.Length = 0 Then t = "0"
-                sdatas = sdatas & t & "."
+                sResult = sResult & t & "."
             Catch
-                sdatas = sdatas & t & "."
+                sResult = sResult & t & "."
             End Try
 		Next 
 		
 		' TrimEnd removes every trailing dot, so an empty last part also disappears. For example
 		' "1.2." gives "1.2".
-		ReformatIPAddress = sdatas.TrimEnd(CType(".", Char()))
+		ReformatIPAddress = sResult.TrimEnd(CType(".", Char()))
 	End Function
 	
 End Module
