@@ -312,9 +312,9 @@ Imports acttllib
         <DispId(10)> _
         Public Function TranslateAddress() As Boolean
             Dim bError As Boolean = False
-            Dim cn As ITAddressTranslationInfo
+            Dim oTranslationInfo As ITAddressTranslationInfo
             Dim nCountryCode As Integer
-            Dim rgxBrackets, rgxNoKeyboardChar, rgxNormalizeNumber As System.Text.RegularExpressions.Regex
+            Dim rgxBrackets, rgxNoKeyboardChar As System.Text.RegularExpressions.Regex
 
             ' Nothing and empty input clear all three number fields and return False; m_Origin is
             ' left unchanged.
@@ -342,7 +342,6 @@ Imports acttllib
             ' Drops every character outside the dialable and separator set; separators left here
             ' are removed later by ExtractSignificantDigits.
             rgxNoKeyboardChar = New System.Text.RegularExpressions.Regex("([^0-9#*A-DTP\[\]\(\)\/ +-:.\x0a\x0c])", System.Text.RegularExpressions.RegexOptions.Compiled)
-            rgxNormalizeNumber = New System.Text.RegularExpressions.Regex("([^0-9#*A-D])", System.Text.RegularExpressions.RegexOptions.Compiled)
 
             Dim sNumber As String = rgxNoKeyboardChar.Replace(mvarNumber, "")
 
@@ -484,7 +483,7 @@ Imports acttllib
 
             oTapi = TapiSingleton.GetTapiInstance
 
-            Dim itaddressxln As ITAddressTranslation
+            Dim oAddressTranslation As ITAddressTranslation
 
             Try
                 'Insert a space between countrycode and national access
@@ -499,13 +498,13 @@ Imports acttllib
 
                 Try
                     ' TAPI collections are 1-based, so this is the first address TAPI reports.
-                    itaddressxln = CType(oTapi.Addresses(1), ITAddressTranslation)
+                    oAddressTranslation = CType(oTapi.Addresses(1), ITAddressTranslation)
 
                     ' Compare tapi digit translation
-                    cn = itaddressxln.TranslateAddress(mvarCanonicalNumber, Nothing, TranslateOption)
+                    oTranslationInfo = oAddressTranslation.TranslateAddress(mvarCanonicalNumber, Nothing, TranslateOption)
 
                     '   return the dialable number
-                    mvarDialableNumber = cn.DialableString
+                    mvarDialableNumber = oTranslationInfo.DialableString
 
                 Catch ex As Exception
                     ' Any failure in this block, including a missing first address, switches to
@@ -516,10 +515,10 @@ Imports acttllib
 
                 If bError Then
                     Try
-                        Dim csa As acttllib.ExtensionItem
-                        csa = New acttllib.ExtensionItemClass
-                        If Not csa Is Nothing Then
-                            With csa
+                        Dim oExtensionItem As acttllib.ExtensionItem
+                        oExtensionItem = New acttllib.ExtensionItemClass
+                        If Not oExtensionItem Is Nothing Then
+                            With oExtensionItem
                                 ' If the fallback also throws, the failure is only logged and the
                                 ' dialable number keeps the value it had before the TAPI step.
                                 .TranslateCanonicalNumber(mvarCanonicalNumber, mvarDialableNumber, mvarCanonicalNumber, TranslateOption)
@@ -533,7 +532,7 @@ Imports acttllib
 
                     '    mandatory for NA  / EUrope canonical translations
 
-                    If (bTranslateRes = False) Or ((cn.TranslationResults And LINETRANSLATERESULT.CANONICAL) = 0) Then
+                    If (bTranslateRes = False) Or ((oTranslationInfo.TranslationResults And LINETRANSLATERESULT.CANONICAL) = 0) Then
                         ' the canonical number has been changed and the dialing prefix added
                         ' therefore, correct the canonical number
                         mvarCanonicalNumber = mvarNumber
@@ -759,7 +758,7 @@ Imports acttllib
 
             If MinExternalAddressSize = 0 Then
                 ' A value of 0 means no setting, so 5 digits becomes the internal/external limit.
-                nMinAdrSize = 5
+                nMinAdrSize = MIN_ADDRESS_SIZE
             Else
                 nMinAdrSize = CInt(MinExternalAddressSize)
             End If
@@ -877,14 +876,11 @@ Imports acttllib
             ' Shared and ByRef: the argument is overwritten with only 0-9, #, * and A-D, and the
             ' new length is returned. Example: "T01-23 45" becomes "012345", 6. "+" is removed
             ' too, so callers test for "+" before calling.
-            Dim CsRes As String
-
             Dim rgxDelAdrChars As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("([^0-9#*A-D])", System.Text.RegularExpressions.RegexOptions.Compiled)
 
-            CsRes = rgxDelAdrChars.Replace(csString, "")
-            csString = CsRes
+            csString = rgxDelAdrChars.Replace(csString, "")
 
-            Return csRes.Length
+            Return csString.Length
         End Function
 
         '   Assign

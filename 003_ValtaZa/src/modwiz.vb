@@ -127,15 +127,7 @@ Friend Module modwiz
 	''' strEDNEx are skipped only when strIPEDN is not blank, so strEDNEx has no effect on its own.
 	''' </summary>
 	Public Function GetSubKeys(ByRef hKey As Integer, ByRef SubKey As String, ByRef col As Collection, ByRef strIPEDN As String, Optional ByRef strEDNEx As String = "") As Boolean
-		Dim phkResult As Short
 		Dim boolInCol As Boolean
-		Dim lUserDefined As Boolean
-		Dim sName As String
-		Dim sClass As String
-		Dim FinishTime As FILETIME
-		Dim lszName As Integer
-		Dim lszClass As Integer
-		Dim i As Short
 		
 		Dim key As RegistryKey
         Dim clef As RegistryKey = Nothing
@@ -144,8 +136,8 @@ Friend Module modwiz
         convertWIN322NETRegistryKey(hKey, clef)
         key = Nothing
 
-        Dim ets As [String]()
-        Dim lc As [String]
+        Dim subKeyNames As [String]()
+        Dim subKeyName As [String]
 
 		
 		' Trim makes a whitespace-only strIPEDN count as blank, which turns off the name filters.
@@ -163,19 +155,19 @@ Friend Module modwiz
 
             If Not key Is Nothing Then
 
-                ets = key.GetSubKeyNames()
+                subKeyNames = key.GetSubKeyNames()
 
 
-                For Each lc In ets
+                For Each subKeyName In subKeyNames
                     If boolInCol Then
-                        If Not lc.Equals("RTYUE") Then
-                            If lc <> strIPEDN And lc <> strEDNEx Then 'second filter need to keep test into confonom dialog...
-                                col.Add((lc)) 'si ca marche pas c'est ok on veut plus ce filtre la...
+                        If Not subKeyName.Equals("RTYUE") Then
+                            If subKeyName <> strIPEDN And subKeyName <> strEDNEx Then 'second filter need to keep test into confonom dialog...
+                                col.Add((subKeyName)) 'si ca marche pas c'est ok on veut plus ce filtre la...
                             End If
                         End If
                     Else
-                        If Not lc.Equals("RTYUE") Then
-                            col.Add((lc))
+                        If Not subKeyName.Equals("RTYUE") Then
+                            col.Add((subKeyName))
                         End If
                     End If
                 Next
@@ -183,7 +175,7 @@ Friend Module modwiz
                 ' True means the key has at least one subkey, even if every name was filtered out
                 ' and nothing was added to col. False means the key is missing, has no subkeys or
                 ' could not be read.
-                If ets.Length = 0 Then
+                If subKeyNames.Length = 0 Then
                     GetSubKeys = False
                 Else
                     GetSubKeys = True
@@ -207,15 +199,7 @@ Friend Module modwiz
 	''' Same as GetSubKeys, but "RTYUE" is kept and only strIPEDN is filtered out.
 	''' </summary>
 	Public Function GetFullSubKeys(ByRef hKey As Integer, ByRef SubKey As String, ByRef col As Collection, ByRef strIPEDN As String) As Boolean
-		Dim phkResult As Short
 		Dim boolInCol As Boolean
-		Dim lUserDefined As Boolean
-		Dim sName As String
-        Dim sClass As String
-		Dim FinishTime As FILETIME
-		Dim lszName As Integer
-		Dim lszClass As Integer
-		Dim i As Short
 		
 
 		Dim key As RegistryKey
@@ -223,8 +207,8 @@ Friend Module modwiz
         convertWIN322NETRegistryKey(hKey, clef)
         key = Nothing
 
-        Dim ets As [String]()
-        Dim lc As [String]
+        Dim subKeyNames As [String]()
+        Dim subKeyName As [String]
 		
 		If Len(Trim(strIPEDN)) > 0 Then
 			boolInCol = True
@@ -239,21 +223,21 @@ Friend Module modwiz
 
             If Not key Is Nothing Then
 
-                ets = key.GetSubKeyNames()
+                subKeyNames = key.GetSubKeyNames()
 
 
 
-                For Each lc In ets
+                For Each subKeyName In subKeyNames
                     If boolInCol Then
-                        If lc <> strIPEDN Then
-                            col.Add((lc))
+                        If subKeyName <> strIPEDN Then
+                            col.Add((subKeyName))
                         End If
                     Else
-                        col.Add((lc))
+                        col.Add((subKeyName))
                     End If
                 Next
 
-                If ets.Length = 0 Then
+                If subKeyNames.Length = 0 Then
                     GetFullSubKeys = False
                 Else
                     GetFullSubKeys = True
@@ -279,15 +263,15 @@ Friend Module modwiz
 		key = Nothing
         convertWIN322NETRegistryKey(lPredefinedKey, pKey)
 		
-		Dim tmp As String
+		Dim subKeyName As String
 		' Collection indexes start at 1. Each item is tried on its own, and a failure is swallowed
 		' so the remaining items are still processed.
 		For i = 1 To col.Count
-			tmp = col.Item(i)
+			subKeyName = col.Item(i)
 			Try
                 key = pKey.OpenSubKey(sSubKeyRef, True)
                 If Not key Is Nothing Then
-                    key.DeleteSubKey(tmp)
+                    key.DeleteSubKey(subKeyName)
                     key.Close()
                 End If
 
@@ -490,14 +474,12 @@ Friend Module modwiz
 	
 	Public Function ReformatIPAddress(ByVal sData As String) As String
         ' Reformating with noms WIN32 IP address in dialog box. It contains 0 in groups of 3.
-		Dim sdatas As String
-        Dim s As String
+		Dim sResult As String
 		Dim t As String
         Dim isNum As Decimal
 		
-		sdatas = String.Empty
-        s = sData
-		For Each t In s.Split(CType(".", Char()))
+		sResult = String.Empty
+		For Each t In sData.Split(CType(".", Char()))
 			
             Try
                 ' The converted number is never used. The call only decides, by throwing or not,
@@ -505,15 +487,15 @@ Friend Module modwiz
                 isNum = Convert.ToDecimal(t)
                 t = t.TrimStart(CType("0", Char()))
                 If t.Length = 0 Then t = "0"
-                sdatas = sdatas & t & "."
+                sResult = sResult & t & "."
             Catch
-                sdatas = sdatas & t & "."
+                sResult = sResult & t & "."
             End Try
 		Next 
 		
 		' TrimEnd removes every trailing dot, so an empty last part also disappears. For example
 		' "1.2." gives "1.2".
-		ReformatIPAddress = sdatas.TrimEnd(CType(".", Char()))
+		ReformatIPAddress = sResult.TrimEnd(CType(".", Char()))
 	End Function
 	
 End Module
