@@ -210,7 +210,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         ' The buffer size caps the INI text at 49 characters. Longer values are truncated.
         ChunkOfString = Space(50)
 
-        MyGLog.Add(3, 1, 4, "- TestingWave() Enter")
+        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- TestingWave() Enter")
         Try
 
             ' IP
@@ -219,20 +219,20 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
                 ' Test if the phone has been lifted or not
 
-                MyGLog.Add(3, 1, 2, "IP API TestWave start")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API TestWave start")
 
                 ret = TestWave(theErr)
 
-                MyGLog.Add(3, 1, 2, "IP API TestWave end")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API TestWave end")
                 If ret = 0 Then
-                    MyGLog.Add(3, 1, 2, "IP API TestWave is Success")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API TestWave is Success")
                 Else
-                    MyGLog.Add(3, 3, 2, "IP API TestWave is KO")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IP API TestWave is KO")
 
                     theErrTyp = 1
                     ' Here the keys use the hex code: ret 153 looks up ERR_99 and ERRLABEL_99.
                     tmpStr = "ERR_" & Hex(ret)
-                    MyGLog.Add(3, 1, 4, "- ErrStr = " & tmpStr)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
 
                     ' read error report in ini file
                     Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
@@ -240,17 +240,17 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     ' when the entry exists but is empty.
                     If Idx <> 0 Then
                         spError = Trim(Mid(ChunkOfString, 1, Idx))
-                        MyGLog.Add(3, 1, 4, "- ErrReport = " & spError)
+                        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrReport = " & spError)
                     End If
 
                     tmpStr = "ERRLABEL_" & Hex(ret)
-                    MyGLog.Add(3, 1, 4, "- ErrStr = " & tmpStr)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
 
                     'readError detail in ini file
                     Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
                     If Idx <> 0 Then
                         theErrorStr = Trim(Mid(ChunkOfString, 1, Idx))
-                        MyGLog.Add(3, 1, 4, "- ErrDetail = " & theErrorStr)
+                        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrDetail = " & theErrorStr)
                     End If
 
                     ' create hex error code
@@ -258,22 +258,22 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     ' to sort drivers errors.
                     errStr = VB6.Format(ret, "02###")
 
-                    MyGLog.Add(3, 1, 4, "- ErrCode = " & errStr)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrCode = " & errStr)
 
                     ' If m_Extension is Nothing, the exception is caught and logged and no message
                     ' box appears.
-                    MyGLog.Add(3, 1, 4, "- NumExts(NumExts.PreferredEntryID).LineName = " & m_Extension.UserLogin)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- NumExts(NumExts.PreferredEntryID).LineName = " & m_Extension.UserLogin)
 
                     ' Add Error dans error trace
-                    MyGLog.AddSeparator(3, 3, 2, "Error information")
+                    MyGLog.AddSeparator(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error information")
 
-                    MyGLog.Add(3, 3, 2, "Error type   : " & theErrTyp.ToString)
-                    MyGLog.Add(3, 3, 2, "Error code   : " & errStr)
-                    MyGLog.Add(3, 3, 2, "error detail : " & theErrorStr)
-                    MyGLog.Add(3, 3, 2, "Error report : " & spError)
-                    MyGLog.Add(3, 3, 2, "Line         : " & m_Extension.UserLogin)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error type   : " & theErrTyp.ToString)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error code   : " & errStr)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "error detail : " & theErrorStr)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error report : " & spError)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Line         : " & m_Extension.UserLogin)
 
-                    MyGLog.AddSeparatorEnd(3, 3, 2)
+                    MyGLog.AddSeparatorEnd(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method)
 
                     ' The message box blocks the calling thread until the user dismisses it.
                     System.Windows.Forms.MessageBox.Show(theErrorStr & vbCrLf & "  " & spError & " - 0x" & Hex(errStr) & "  (" & theErrTyp.ToString & ")", "Line " & m_Extension.UserLogin, Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
@@ -285,7 +285,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
         Catch ex As Exception
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "TestingWave exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "TestingWave exception occurs : " & ex.ToString)
         End Try
 
         Return ret
@@ -362,7 +362,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     ' is then put on hook so that it starts without an active call.
                     MyHandset.Capture(m_IPPhoneForm.Handle.ToInt32, m_MyHandSetPort)
                     If Not m_MyHandset Is Nothing Then
-                        MyGLog.Add(3, 1, 4, "SetHandSet(OnHookHandSet)")
+                        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "SetHandSet(OnHookHandSet)")
                         m_MyHandset.OnHookHandset()
                     End If
                 Else
@@ -372,7 +372,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             End If
 
         Catch ex As Exception
-            MyGLog.Add(3, 3, 2, "SetExtHandset exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "SetExtHandset exception occurs : " & ex.ToString)
         End Try
 
         Return True
@@ -433,24 +433,24 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
                         If m_Extension.UserLogin = m_Edn Then
                             m_bEdnIp = True
-                            MyGLog.Add(3, 1, 4, "- StartIpApi begin with EdnIP = " & m_Extension.UserLogin)
+                            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- StartIpApi begin with EdnIP = " & m_Extension.UserLogin)
                             iIpApiReturnCode = StartIpApi(m_Extension.UserLogin)
                             If iIpApiReturnCode <> ipApiError.Success Then
-                                MyGLog.Add(3, 3, 2, "IPSetInit - StartIpApi failed with EdnIP = " & m_Extension.UserLogin & " and return code = " & iIpApiReturnCode.ToString())
+                                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - StartIpApi failed with EdnIP = " & m_Extension.UserLogin & " and return code = " & iIpApiReturnCode.ToString())
                                 b = False
                             End If
                         End If
 
                     Else
-                        MyGLog.Add(3, 3, 2, "IPSetInit - Don't start IPAPI, UserLogin not correct")
+                        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - Don't start IPAPI, UserLogin not correct")
                         b = False
                     End If
                 Else
-                    MyGLog.Add(3, 3, 2, "IPSetInit - Don't start IPAPI, UserLogin is null")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - Don't start IPAPI, UserLogin is null")
                     b = False
                 End If
             Else
-                MyGLog.Add(3, 3, 2, "IPSetInit - Don't start IPAPI, ExtensionItem is null")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - Don't start IPAPI, ExtensionItem is null")
                 b = False
             End If
 
@@ -488,7 +488,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
         Catch ex As Exception
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "IPSetInit exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit exception occurs : " & ex.ToString)
         End Try
 
         Return True
@@ -509,9 +509,9 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     <System.Runtime.InteropServices.DispId(3)> _
     Sub ForceLoadAudioProperties(ByVal filePath As String)
         ' load audio files
-        MyGLog.Add(3, 1, 2, "IP API LoadAudioProperties start")
+        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API LoadAudioProperties start")
         LoadAudioProperties(filePath)
-        MyGLog.Add(3, 1, 2, "IP API LoadAudioProperties end")
+        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API LoadAudioProperties end")
     End Sub
 
     ''' <summary>
@@ -532,19 +532,19 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 End If
                 ' unload Dll
                 If (m_Hlibrary) Then
-                    MyGLog.Add(3, 1, 2, "IP API CloseTSCIP start")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API CloseTSCIP start")
                     CloseTSCIP()
-                    MyGLog.Add(3, 1, 2, "IP API CloseTSCIP end")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API CloseTSCIP end")
                 End If
 
             End If
 
             ' FreeLibrary , if loaded
             If (m_Hlibrary) Then
-                MyGLog.Add(3, 1, 4, "- FreeLibrary - In ")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- FreeLibrary - In ")
                 FreeLibrary(m_Hlibrary)
                 m_Hlibrary = 0
-                MyGLog.Add(3, 1, 4, "- FreeLibrary - Out ")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- FreeLibrary - Out ")
             End If
 
             If (m_bEdnIp And (m_MyHandset Is Nothing = False)) Then
@@ -556,7 +556,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
         Catch ex As Exception
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "IPSetClose exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetClose exception occurs : " & ex.ToString)
         End Try
 
     End Function '  IPSetClose()
@@ -587,7 +587,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                                 ' Keep old value of ichaengetics state to be used
                         End Select
                     Else
-                        MyGLog.Add(3, 3, 2, "OnPropertyChangeForIPTel: value is empty")
+                        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "OnPropertyChangeForIPTel: value is empty")
                     End If
 
                 Case Else
@@ -595,7 +595,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
         Catch ex As Exception
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "OnPropertyChangeForIPTel exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "OnPropertyChangeForIPTel exception occurs : " & ex.ToString)
         End Try
 
 
@@ -660,7 +660,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                         For ii = 0 To lThreadLong1
                             sSigData = sSigData & " 0x" & Hex(bThreadData2(ii))
                         Next ii
-                        MyGLog.Add(3, 1, 4, "IPAPITimerProc() lThreadLong = " & _
+                        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "IPAPITimerProc() lThreadLong = " & _
                     CStr(lThreadLong1) & " ThreadData() =" & sSigData)
 
                         'determine errors Media type
@@ -697,7 +697,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                                 theErr = theErr + "  ErrDetail = " & errDet
                             End If
 
-                            MyGLog.Add(3, 3, 2, "IPAPITimerProc() media error occurs : " & theErr)
+                            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPAPITimerProc() media error occurs : " & theErr)
 
                             ' The fields are joined with '#' as
                             ' tmpBefore#iSigData#errTyp#errRep#errDet. With no INI entries this
@@ -721,7 +721,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             ' stop later polls.
             m_bWaitingRes = False
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "IPAPITimerProc() exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPAPITimerProc() exception occurs : " & ex.ToString)
         End Try
 
     End Sub
@@ -785,29 +785,29 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
                 If RetCodeRead <> 0 Then
                     ' Set IP library mode to ABERS
-                    MyGLog.Add(3, 1, 2, "IP API SetStack with ABERS start")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API SetStack with ABERS start")
                     SetStack(IF_ABERS)
-                    MyGLog.Add(3, 1, 2, "IP API SetStack with ABERS end")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API SetStack with ABERS end")
                 Else
                     RegCloseKey(HkeyRead)
                     ' Set IP library mode to  BOARD
-                    MyGLog.Add(3, 1, 2, "IP API SetStack with IP_API start")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API SetStack with IP_API start")
                     SetStack(IF_IP_API)
-                    MyGLog.Add(3, 1, 2, "IP API SetStack with IP_API end")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API SetStack with IP_API end")
                 End If
 
                 'initialization of IpApi
-                MyGLog.Add(3, 1, 4, "- InitTSCIP begin, Codec is " & ipSettings & " , IP Address is " & m_sIpAddress & ", EDN is " & strEdnIP)
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- InitTSCIP begin, Codec is " & ipSettings & " , IP Address is " & m_sIpAddress & ", EDN is " & strEdnIP)
 
-                MyGLog.Add(3, 1, 2, "IP API InitTSCIP start")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API InitTSCIP start")
                 cIpStack = InitTSCIP(THIRD_PARTY, CInt(Val(ipSettings)), m_sIpAddress, nTables, 0)
-                MyGLog.Add(3, 1, 2, "IP API InitTSCIP end")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API InitTSCIP end")
 
                 If cIpStack <> 0 Then
-                    MyGLog.Add(3, 3, 2, "IP API InitTSCIP is KO")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IP API InitTSCIP is KO")
 
                 Else
-                    MyGLog.Add(3, 1, 2, "IP API InitTSCIP is Success")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API InitTSCIP is Success")
 
                     ' set a timer to capture bdg String
 
@@ -822,7 +822,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 'End Labo IP
                 '****************************************************************************************
             Else
-                MyGLog.Add(3, 3, 2, "StartIpApi - UASig.dll is not found!!!")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "StartIpApi - UASig.dll is not found!!!")
                 cIpStack = ipApiError.ErrorLoadUaSig
             End If
 
@@ -843,7 +843,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 FreeLibrary(m_Hlibrary)
                 m_Hlibrary = 0
             End If
-            MyGLog.Add(3, 3, 2, "StartIpApi exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "StartIpApi exception occurs : " & ex.ToString)
             retCode = ipApiError.ErrorIpApiInternal
 
 
@@ -870,7 +870,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim ChunkOfString As String
 
         Try
-            MyGLog.Add(3, 1, 4, "- DisplayError enter")
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- DisplayError enter")
             theErrorStr = ""
             spError = ""
             tmpErr = 0
@@ -880,29 +880,29 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             ' read error type
             theErrorIPID = Trim(Hex(theErr))
             tmpStr = "ERRTYPE_" & theErrorIPID
-            MyGLog.Add(3, 1, 4, "- ErrStr = " & tmpStr)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
 
             ' A missing ERRTYPE_ key yields the default "4", so theErrTyp becomes 4.
             Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "4", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
 
-            MyGLog.Add(3, 1, 4, "- nSize = " & CStr(Idx))
-            MyGLog.Add(3, 1, 4, "- ret = " & ChunkOfString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- nSize = " & CStr(Idx))
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ret = " & ChunkOfString)
 
             If Idx <> 0 Then
                 theErrTyp = CInt(Trim(Mid(ChunkOfString, 1, Idx)))
-                MyGLog.Add(3, 1, 4, "- theErrTyp = " & CStr(theErrTyp))
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- theErrTyp = " & CStr(theErrTyp))
 
             End If
             ' read error report
 
             tmpStr = "ERR_" & theErrorIPID
-            MyGLog.Add(3, 1, 4, "- ErrStr = " & tmpStr)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
 
             Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
 
             If Idx <> 0 Then
                 spError = Trim(Mid(ChunkOfString, 1, Idx))
-                MyGLog.Add(3, 1, 4, "- ErrReport = " & spError)
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrReport = " & spError)
 
             End If
 
@@ -913,29 +913,29 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
             If Idx <> 0 Then
                 theErrorStr = Trim(Mid(ChunkOfString, 1, Idx))
-                MyGLog.Add(3, 1, 4, "- ErrDetail = " & theErrorStr)
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrDetail = " & theErrorStr)
 
             End If
 
             errStr = VB6.Format(theErr, "02###")
-            MyGLog.Add(3, 1, 4, "- ErrCode = " & errStr)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrCode = " & errStr)
 
 
             ' Add Error dans error trace
-            MyGLog.AddSeparator(3, 3, 2, "Error information")
+            MyGLog.AddSeparator(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error information")
 
-            MyGLog.Add(3, 3, 2, "Error type   : " & theErrTyp.ToString)
-            MyGLog.Add(3, 3, 2, "Error code   : " & errStr)
-            MyGLog.Add(3, 3, 2, "error detail : " & theErrorStr)
-            MyGLog.Add(3, 3, 2, "Error report : " & spError)
-            MyGLog.Add(3, 3, 2, "Line         : " & m_Extension.UserLogin)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error type   : " & theErrTyp.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error code   : " & errStr)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "error detail : " & theErrorStr)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Error report : " & spError)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "Line         : " & m_Extension.UserLogin)
 
-            MyGLog.AddSeparatorEnd(3, 3, 2)
+            MyGLog.AddSeparatorEnd(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method)
 
             System.Windows.Forms.MessageBox.Show(theErrorStr & vbCrLf & "  " & spError & " - 0x" & Hex(errStr) & "  (" & theErrTyp.ToString & ")", "Line " & m_Extension.UserLogin, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
 
         Catch ex As Exception ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "DisplayError exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "DisplayError exception occurs : " & ex.ToString)
 
         End Try
 
@@ -954,7 +954,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             If IsEdnIP Then
 
                 ' Test if the phone has been lifted or not
-                MyGLog.Add(3, 1, 2, "IP API TestWave start")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API TestWave start")
 
                 For Idx = 1 To m_CallItems.Count
                     If m_CallItems(Idx).State = CallItem.aocCallStates.CallStateConnected Then
@@ -970,21 +970,21 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     ret = 0
                 End If
 
-                MyGLog.Add(3, 1, 2, "IP API TestWave end")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API TestWave end")
                 If ret = 0 Then
-                    MyGLog.Add(3, 1, 2, "OffHookHandset - " & action & " TestWave is Success")
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "OffHookHandset - " & action & " TestWave is Success")
                     If Not MyHandset Is Nothing Then
                         m_MyHandset.OffHookHandset()
                     End If
                     Return True
 
                 Else
-                    MyGLog.Add(3, 3, 2, "OffHookHandset - " & action & " TestWave is KO - ret : " & ret.ToString)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "OffHookHandset - " & action & " TestWave is KO - ret : " & ret.ToString)
                     Return False
                 End If
             Else
 
-                MyGLog.Add(3, 1, 4, "OffHookHandset - " & action & " with physical set")
+                MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "OffHookHandset - " & action & " with physical set")
                 Return True
 
             End If
@@ -992,7 +992,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
         Catch ex As Exception
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "OffHookHandset exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "OffHookHandset exception occurs : " & ex.ToString)
         End Try
 
     End Function
@@ -1022,7 +1022,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             End If
         Catch ex As Exception
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 2, "OnHookHandset exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "OnHookHandset exception occurs : " & ex.ToString)
         End Try
         Return bResult
     End Function
@@ -1036,7 +1036,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' </summary>
     Private Sub m_MyHandset_HookOff() Handles m_MyHandset.HookOff
 
-        MyGLog.Add(3, 1, 4, "Hook off")
+        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "Hook off")
         ' When offHooking handset
         Try
 
@@ -1072,7 +1072,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Catch ex As Exception
             m_MyHandset.OnHookHandset()
             m_bHooKbyHandset = False
-            MyGLog.Add(3, 3, 2, "m_MyHandset_HookOff exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "m_MyHandset_HookOff exception occurs : " & ex.ToString)
         End Try
 
     End Sub
@@ -1080,7 +1080,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     Private Sub m_MyHandset_HookOn() Handles m_MyHandset.HookOn
 
 
-        MyGLog.Add(3, 1, 4, "Hook on")
+        MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "Hook on")
 
 
         Try
@@ -1107,7 +1107,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
             m_MyHandset.OffHookHandset()
             m_bHooKbyHandset = True
-            MyGLog.Add(3, 3, 2, "m_MyHandset_HookOn exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "m_MyHandset_HookOn exception occurs : " & ex.ToString)
         End Try
 
 
@@ -1130,7 +1130,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
         Catch ex As Exception
             ' une exception a eu lieu
-            MyGLog.Add(3, 3, 5, "NotifyRingingState exception occurs : " & ex.ToString)
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Unexpected, "NotifyRingingState exception occurs : " & ex.ToString)
         End Try
 
     End Function
