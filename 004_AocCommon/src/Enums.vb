@@ -1,4 +1,4 @@
-' Which component writes a log line. IpApi passes raw values: 3 is ValtaZa.
+' Which component writes a log line.
 Public Enum Assembly
     General = 0
     Dial = 1
@@ -38,7 +38,7 @@ Public Enum Severity
     Exeption = 3
 End Enum
 
-' Log category. IpApi passes raw values: 2 a method's steps, 4 details, 5 the unexpected.
+' Log category.
 Public Enum Category
     Unknown = 0
     Init = 1
