@@ -741,7 +741,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim HkeyRead As IntPtr
         Dim RetCodeRead As Integer
         Dim baseregKey As String, subKey As String
-        Dim retVal As String = String.Empty
         Dim ipSettings As String = String.Empty
         Dim ipRegSettings As New aocutils.CRegSettings
 
@@ -862,7 +861,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim theErrorIPID As String 'for error code and magnitude in hex
         Dim theErrorStr As String  ' for error detail
         Dim spError As String
-        Dim tmpErr As Integer
         Dim theErrTyp As Integer
         Dim Idx As Integer
         Dim errStr As String
@@ -873,7 +871,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- DisplayError enter")
             theErrorStr = ""
             spError = ""
-            tmpErr = 0
             theErrTyp = 1
             ChunkOfString = Space(200)
 

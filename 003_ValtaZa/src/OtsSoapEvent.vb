@@ -279,10 +279,9 @@ Imports System.Threading
             ' The request is stored before BeginGetResponse so that Dispose and the suspend
             ' handler can abort it while it is outstanding.
             myRequestState.request = request
-            Dim result As IAsyncResult
             ' BeginGetResponse returns at once. myRequestState travels as the async state, so the
             ' callback can reach the initiator and buffer.
-            result = myRequestState.request.BeginGetResponse(New AsyncCallback(AddressOf OtsSoapEvent.RespCallback), myRequestState)
+            myRequestState.request.BeginGetResponse(New AsyncCallback(AddressOf OtsSoapEvent.RespCallback), myRequestState)
 
         Catch excep As Exception
             If Not request Is Nothing Then
