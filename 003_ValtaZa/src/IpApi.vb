@@ -702,7 +702,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                             ' The fields are joined with '#' as
                             ' tmpBefore#iSigData#errTyp#errRep#errDet. With no INI entries this
                             ' gives "153#146#4#N/A#N/A".
-                            theErr = CInt(tmpBefore).ToString & "#" & CInt(iSigData).ToString & "#" & errTyp.ToString & "#" & errRep & "#" & errDet
+                            theErr = tmpBefore.ToString & "#" & iSigData.ToString & "#" & errTyp.ToString & "#" & errRep & "#" & errDet
 
                             ' This runs on a thread-pool thread, not on the thread that owns the
                             ' extension or the form.
