@@ -666,10 +666,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                         'determine errors Media type
                         tmpBefore = bThreadData2(2)
                         iSigData = tmpBefore
-                        If (tmpBefore = 153) Then
+                        If (tmpBefore = ipApiError.ErrorMedia) Then
                             iSigData = bThreadData2(3)
                         End If
-                        If iSigData <> 151 And iSigData <> 0 Then
+                        If iSigData <> ipApiError.TscipConnected And iSigData <> 0 Then
                             theErr = "  theErr=0x" & Hex(iSigData) & " - " & CStr(iSigData)
                             ' These keys use the decimal code, e.g. ERRTYPE_146, ERR_146 and
                             ' ERRLABEL_146. DisplayError and TestingWave look some of the same
@@ -780,9 +780,9 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 ' &H80000001 is HKEY_CURRENT_USER. If the AbersOff key exists, the open succeeds
                 ' and the IP_API board stack is chosen. Any failure to open it, including a
                 ' missing key, selects ABERS.
-                RetCodeRead = RegOpenKeyEx(New IntPtr(&H80000001), subKey, 0, KEY_READ, HkeyRead)
+                RetCodeRead = RegOpenKeyEx(New IntPtr(aocutils.CRegSettings.CST_HKEY.HKEY_CURRENT_USER), subKey, 0, KEY_READ, HkeyRead)
 
-                If RetCodeRead <> 0 Then
+                If RetCodeRead <> ERROR_SUCCESS Then
                     ' Set IP library mode to ABERS
                     MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API SetStack with ABERS start")
                     SetStack(IF_ABERS)
@@ -802,7 +802,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 cIpStack = InitTSCIP(THIRD_PARTY, CInt(Val(ipSettings)), m_sIpAddress, nTables, 0)
                 MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API InitTSCIP end")
 
-                If cIpStack <> 0 Then
+                If cIpStack <> ipApiError.Success Then
                     MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IP API InitTSCIP is KO")
 
                 Else
