@@ -395,13 +395,13 @@ Imports System.Threading
 
                 MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "OTSSoapEvent::HandleXml Soap Message deserialization")
                 'Remove Envelope for use SoapMessage.GetBodyObject when only Body contain the message.
-                Dim TmpNode As Xml.XmlNode
+                Dim wrapperNode As Xml.XmlNode
                 ' GetBodyObject reads the Body's child as the object, so the response wrapper
                 ' element is lifted out and its children are put directly under Body.
-                TmpNode = mySoap.Body.FirstChild
-                mySoap.Body.RemoveChild(TmpNode)
+                wrapperNode = mySoap.Body.FirstChild
+                mySoap.Body.RemoveChild(wrapperNode)
 
-                For Each sNode As Xml.XmlNode In TmpNode.ChildNodes
+                For Each sNode As Xml.XmlNode In wrapperNode.ChildNodes
                     ' Add Child Node to Body
                     mySoap.Body.AppendChild(sNode)
                 Next
