@@ -409,7 +409,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     <ComVisible(False)> Public Function IPSetInit(ByRef iIpApiReturnCode As Integer) As Boolean
 
 
-        Dim b As Boolean
+        Dim initOk As Boolean
         Dim ipRegSettings As aocutils.CRegSettings
 
         Try
@@ -419,7 +419,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             iIpApiReturnCode = 0
 
             ipRegSettings = New aocutils.CRegSettings
-            b = True
+            initOk = True
 
             ' Is a configured Ip API line
             ipRegSettings.Company = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).CompanyName
@@ -437,24 +437,24 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                             iIpApiReturnCode = StartIpApi(m_Extension.UserLogin)
                             If iIpApiReturnCode <> ipApiError.Success Then
                                 MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - StartIpApi failed with EdnIP = " & m_Extension.UserLogin & " and return code = " & iIpApiReturnCode.ToString())
-                                b = False
+                                initOk = False
                             End If
                         End If
 
                     Else
                         MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - Don't start IPAPI, UserLogin not correct")
-                        b = False
+                        initOk = False
                     End If
                 Else
                     MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - Don't start IPAPI, UserLogin is null")
-                    b = False
+                    initOk = False
                 End If
             Else
                 MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Error, AocCommon.Category.Method, "IPSetInit - Don't start IPAPI, ExtensionItem is null")
-                b = False
+                initOk = False
             End If
 
-            If b = False Then
+            If initOk = False Then
                 Return (False)
             End If
 
@@ -735,7 +735,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
         Dim cIpStack As Integer
         Dim retCode As Integer = 0
-        Dim nTables As Integer
+        Dim segmentSize As Integer
 
 
         Dim HkeyRead As IntPtr
@@ -754,7 +754,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
             ipRegSettings.Company = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).CompanyName
             ipRegSettings.AppName = "TSpi_CSTA"
-            nTables = 0
+            segmentSize = 0
 
             'Labo IP 1.3 Initialisation of Abers registr parameter for X-Ten support 
             'Labo IP 1.3.12 Initialisation of Abers registr parameter for X-Ten support 
@@ -799,7 +799,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                 MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- InitTSCIP begin, Codec is " & ipSettings & " , IP Address is " & m_sIpAddress & ", EDN is " & strEdnIP)
 
                 MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API InitTSCIP start")
-                cIpStack = InitTSCIP(THIRD_PARTY, CInt(Val(ipSettings)), m_sIpAddress, nTables, 0)
+                cIpStack = InitTSCIP(THIRD_PARTY, CInt(Val(ipSettings)), m_sIpAddress, segmentSize, 0)
                 MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Method, "IP API InitTSCIP end")
 
                 If cIpStack <> ipApiError.Success Then
