@@ -205,7 +205,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim Idx As Integer
         Dim ChunkOfString As String
         Dim theErrorStr As String = ""
-        Dim tmpStr As String
+        Dim iniKey As String
 
         ' The buffer size caps the INI text at 49 characters. Longer values are truncated.
         ChunkOfString = Space(50)
@@ -231,11 +231,11 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
                     theErrTyp = 1
                     ' Here the keys use the hex code: ret 153 looks up ERR_99 and ERRLABEL_99.
-                    tmpStr = "ERR_" & Hex(ret)
-                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
+                    iniKey = "ERR_" & Hex(ret)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & iniKey)
 
                     ' read error report in ini file
-                    Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
+                    Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
                     ' A missing key still copies the default "N/A" and returns 3, so Idx is 0 only
                     ' when the entry exists but is empty.
                     If Idx <> 0 Then
@@ -243,11 +243,11 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                         MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrReport = " & spError)
                     End If
 
-                    tmpStr = "ERRLABEL_" & Hex(ret)
-                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
+                    iniKey = "ERRLABEL_" & Hex(ret)
+                    MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & iniKey)
 
                     'readError detail in ini file
-                    Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
+                    Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
                     If Idx <> 0 Then
                         theErrorStr = Trim(Mid(ChunkOfString, 1, Idx))
                         MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrDetail = " & theErrorStr)
@@ -624,7 +624,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim errTyp As Integer
         Dim errDet As String
         Dim errRep As String
-        Dim tmpStr As String
+        Dim iniKey As String
         Dim Idx As Integer
         Dim tmpBefore As Integer
         Dim Retour As String
@@ -674,24 +674,24 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                             ' These keys use the decimal code, e.g. ERRTYPE_146, ERR_146 and
                             ' ERRLABEL_146. DisplayError and TestingWave look some of the same
                             ' keys up in hex, so the INI file has to hold both forms.
-                            tmpStr = "ERRTYPE_" & Trim(CStr(iSigData))
+                            iniKey = "ERRTYPE_" & Trim(CStr(iSigData))
                             'read error type in ini file
-                            Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "4", Retour, Retour.Length, "Cstasp.ini")
+                            Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "4", Retour, Retour.Length, "Cstasp.ini")
                             If Idx <> 0 Then
                                 errTyp = CInt(Trim(Mid(Retour, 1, Idx)))
                                 theErr = theErr + "  ErrType = " & CStr(errTyp)
                             End If
 
                             'read error report in ini file
-                            tmpStr = "ERR_" & Trim(CStr(iSigData))
-                            Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", Retour, Retour.Length, "Cstasp.ini")
+                            iniKey = "ERR_" & Trim(CStr(iSigData))
+                            Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "N/A", Retour, Retour.Length, "Cstasp.ini")
                             If Idx <> 0 Then
                                 errRep = Trim(Mid(Retour, 1, Idx))
                                 theErr = theErr + "  ErrReport = " & errRep
                             End If
-                            tmpStr = "ERRLABEL_" & Trim(CStr(iSigData))
+                            iniKey = "ERRLABEL_" & Trim(CStr(iSigData))
                             'readError detail in ini file
-                            Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", Retour, Retour.Length, "Cstasp.ini")
+                            Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "N/A", Retour, Retour.Length, "Cstasp.ini")
                             If Idx <> 0 Then
                                 errDet = Trim(Mid(Retour, 1, Idx))
                                 theErr = theErr + "  ErrDetail = " & errDet
@@ -864,7 +864,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim theErrTyp As Integer
         Dim Idx As Integer
         Dim errStr As String
-        Dim tmpStr As String
+        Dim iniKey As String
         Dim ChunkOfString As String
 
         Try
@@ -876,11 +876,11 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
             ' read error type
             theErrorIPID = Trim(Hex(theErr))
-            tmpStr = "ERRTYPE_" & theErrorIPID
-            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
+            iniKey = "ERRTYPE_" & theErrorIPID
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & iniKey)
 
             ' A missing ERRTYPE_ key yields the default "4", so theErrTyp becomes 4.
-            Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "4", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
+            Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "4", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
 
             MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- nSize = " & CStr(Idx))
             MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ret = " & ChunkOfString)
@@ -892,10 +892,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             End If
             ' read error report
 
-            tmpStr = "ERR_" & theErrorIPID
-            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & tmpStr)
+            iniKey = "ERR_" & theErrorIPID
+            MyGLog.Add(AocCommon.Assembly.ValtaZa, AocCommon.Severity.Information, AocCommon.Category.Trace, "- ErrStr = " & iniKey)
 
-            Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
+            Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
 
             If Idx <> 0 Then
                 spError = Trim(Mid(ChunkOfString, 1, Idx))
@@ -904,9 +904,9 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             End If
 
             ' read error detail
-            tmpStr = "ERRLABEL_" & Trim(CStr(theErr))
+            iniKey = "ERRLABEL_" & Trim(CStr(theErr))
 
-            Idx = GetPrivateProfileString("ENGLISH_STRINGS", tmpStr, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
+            Idx = GetPrivateProfileString("ENGLISH_STRINGS", iniKey, "N/A", ChunkOfString, ChunkOfString.Length, "Cstasp.ini")
 
             If Idx <> 0 Then
                 theErrorStr = Trim(Mid(ChunkOfString, 1, Idx))
