@@ -548,13 +548,11 @@ Imports System.Threading
     Private Sub AnalyseEvent(ByVal strHttpResponse As String)
         MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "Begin Sub OTSSoapEvent::AnalyseEvent")
         Dim nPos As Integer
-        Dim soapXml As String = System.String.Copy("")
         ' Anything before the first "<" is skipped. If the response has no "<" at all, nothing is
         ' handled and no event is raised.
         nPos = strHttpResponse.IndexOf("<", 0, strHttpResponse.Length)
         If nPos <> -1 Then
-            soapXml = strHttpResponse.Substring(nPos, strHttpResponse.Length - nPos)
-            HandleXml(soapXml)
+            HandleXml(strHttpResponse.Substring(nPos, strHttpResponse.Length - nPos))
         End If
         MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "End Sub OTSSoapEvent::AnalyseEvent")
     End Sub
