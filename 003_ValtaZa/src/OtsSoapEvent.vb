@@ -279,10 +279,9 @@ Imports System.Threading
             ' The request is stored before BeginGetResponse so that Dispose and the suspend
             ' handler can abort it while it is outstanding.
             myRequestState.request = request
-            Dim result As IAsyncResult
             ' BeginGetResponse returns at once. myRequestState travels as the async state, so the
             ' callback can reach the initiator and buffer.
-            result = myRequestState.request.BeginGetResponse(New AsyncCallback(AddressOf OtsSoapEvent.RespCallback), myRequestState)
+            myRequestState.request.BeginGetResponse(New AsyncCallback(AddressOf OtsSoapEvent.RespCallback), myRequestState)
 
         Catch excep As Exception
             If Not request Is Nothing Then
@@ -396,13 +395,13 @@ Imports System.Threading
 
                 MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "OTSSoapEvent::HandleXml Soap Message deserialization")
                 'Remove Envelope for use SoapMessage.GetBodyObject when only Body contain the message.
-                Dim TmpNode As Xml.XmlNode
+                Dim wrapperNode As Xml.XmlNode
                 ' GetBodyObject reads the Body's child as the object, so the response wrapper
                 ' element is lifted out and its children are put directly under Body.
-                TmpNode = mySoap.Body.FirstChild
-                mySoap.Body.RemoveChild(TmpNode)
+                wrapperNode = mySoap.Body.FirstChild
+                mySoap.Body.RemoveChild(wrapperNode)
 
-                For Each sNode As Xml.XmlNode In TmpNode.ChildNodes
+                For Each sNode As Xml.XmlNode In wrapperNode.ChildNodes
                     ' Add Child Node to Body
                     mySoap.Body.AppendChild(sNode)
                 Next
@@ -549,13 +548,11 @@ Imports System.Threading
     Private Sub AnalyseEvent(ByVal strHttpResponse As String)
         MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "Begin Sub OTSSoapEvent::AnalyseEvent")
         Dim nPos As Integer
-        Dim soapXml As String = System.String.Copy("")
         ' Anything before the first "<" is skipped. If the response has no "<" at all, nothing is
         ' handled and no event is raised.
         nPos = strHttpResponse.IndexOf("<", 0, strHttpResponse.Length)
         If nPos <> -1 Then
-            soapXml = strHttpResponse.Substring(nPos, strHttpResponse.Length - nPos)
-            HandleXml(soapXml)
+            HandleXml(strHttpResponse.Substring(nPos, strHttpResponse.Length - nPos))
         End If
         MyGLog.Add(AocCommon.Assembly.valtaZa, Severity.Sev_INFO, Category.WmcInfo, "End Sub OTSSoapEvent::AnalyseEvent")
     End Sub
