@@ -70,7 +70,7 @@ namespace Lormevan.Telephony.Pimphony.Logging.Formatters
                 default:
                     bufferBuilder.Append(" | Unsp. | ");
                     break;
-            };
+            }
 
             bufferBuilder.Append(log.Category);
             // Pads the category to 20 characters, with the same overflow and null behaviour as the
