@@ -15,7 +15,7 @@ Public Class CRegSettings
     Private Const REG_OPTION_VOLATILE As Short = &H1
     Private Const REG_OPTION_CREATE_LINK As Short = &H2
     Private Const REG_OPTION_BACKUP_RESTORE As Short = &H4
-    Private Const delete As Integer = &H10000
+    Private Const DELETE As Integer = &H10000
     Private Const READ_CONTROL As Integer = &H20000
     Private Const WRITE_DAC As Integer = &H40000
     Private Const WRITE_OWNER As Integer = &H80000
@@ -52,18 +52,15 @@ Public Class CRegSettings
 
 
     Private Const defCompany As String = "Lormevan"
-    ''' <summary>
-    ''' Same value as CST_HKEY.HKEY_CURRENT_USER.
-    ''' </summary>
-    Private defHKey As Integer = &H80000001
+    Private defHKey As Integer = CST_HKEY.HKEY_CURRENT_USER
     Private Const defMSubKey As String = "Software" 'set product prdouct type
     Private MyGLog As New AocCommon.Log
-    '-- reg utilisã©
+    '-- reg utilisé
     '--HKEY_CLASSES_ROOT 
     '--HKEY_CURRENT_USER 
     '--HKEY_LOCAL_MACHINE 
     '--HKEY_USERS 
-    '-- reg non utilisã©
+    '-- reg non utilisé
     '--HKEY_CURRENT_CONFIG 
     '--HKEY_DYN_DATA 
     '--HKEY_PERFORMANCE_DATA
@@ -106,7 +103,7 @@ Public Class CRegSettings
         End Get
         Set(ByVal Value As CST_HKEY)
             ' Only the seven roots in CST_HKEY are kept. Any other value falls back to defHKey.
-            If Value >= &H80000000 And Value <= &H80000006 Then
+            If Value >= CST_HKEY.HKEY_CLASSES_ROOT And Value <= CST_HKEY.HKEY_DYN_DATA Then
                 m_HKey = CType(Value, Integer)
             Else
                 m_HKey = defHKey
@@ -218,7 +215,6 @@ Public Class CRegSettings
         Me.hKey = hKey
         Me.AppName = AppName
 
-        Dim f As Integer
         Dim FKey As Microsoft.Win32.RegistryKey = Nothing
         convertWIN322NETRegistryKey(m_HKey, FKey)
         If Len(Key) Then
@@ -239,7 +235,7 @@ Public Class CRegSettings
 
         End If
 
-        DeleteKey = (f = 0)
+        DeleteKey = True
 
     End Function
 
@@ -504,7 +500,6 @@ BadReadReg:
     Public Function GetDwordRegistryValue(ByVal hKey As Integer, ByVal KeyName As String, ByVal ValueName As String, Optional ByVal DefaultValue As String = "") As Long
 
 
-        Dim result As Long
         Dim hKeyResult As IntPtr
         Dim resultType As Long
         Dim resultData As Long
