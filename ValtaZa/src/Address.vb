@@ -385,7 +385,7 @@ Imports acttllib
                 ' For a number still led by T or P, only the canonical copy loses that letter and
                 ' any outside-access prefix that follows it; sNumber then follows the canonical
                 ' copy.
-                If (((m_Origin And LINETRANSLATERESULT.INTERNATIONAL) = 0) And ((mvarNumber.Chars(0) = "T"c) Or (mvarNumber.Chars(0) = "P"c))) Then
+                If (((m_Origin And lanralinAddressCallOrigin.OriginInternal) = 0) And ((mvarNumber.Chars(0) = "T"c) Or (mvarNumber.Chars(0) = "P"c))) Then
 
                     ' Remove possible Prime char conditions    
                     mvarCanonicalNumber = mvarCanonicalNumber.Remove(0, 1)
